@@ -39,14 +39,14 @@ Public Class MessageFilter
 
     Private Function IOleMessageFilter_HandleInComingCall(ByVal dwCallType As Int32, _
         ByVal hTaskCallee As IntPtr, ByVal dwTickCount As Int32, ByVal dwRejectType As IntPtr) As Int32 _
-        Implements ProjectConverter.IOleMessageFilter.HandleInComingCall
+        Implements IOleMessageFilter.HandleInComingCall
         Return CType(SERVERCALL.SERVERCALL_HANDLED, Int32)
     End Function
     ''' <summary>
     ''' wait till VS done with COM
     ''' </summary>
     Private Function IOleMessageFilter_MessagePending(ByVal hTaskCallee As System.IntPtr, ByVal dwTickCount As Int32, _
-        ByVal dwPendingType As Int32) As Int32 Implements ProjectConverter.IOleMessageFilter.MessagePending
+        ByVal dwPendingType As Int32) As Int32 Implements IOleMessageFilter.MessagePending
 
         Return CType(PENDINGMSG.PENDINGMSG_WAITDEFPROCESS, Int32)
     End Function
@@ -56,7 +56,7 @@ Public Class MessageFilter
     ''' call fails in the caller.
     ''' </summary>
     Private Function IOleMessageFilter_RetryRejectedCall(ByVal hTaskCallee As System.IntPtr, ByVal dwTickCount As Int32, _
-        ByVal dwRejectType As Int32) As Int32 Implements ProjectConverter.IOleMessageFilter.RetryRejectedCall
+        ByVal dwRejectType As Int32) As Int32 Implements IOleMessageFilter.RetryRejectedCall
 
         ' Thread call was refused, try again.
         If dwRejectType = CType(SERVERCALL.SERVERCALL_RETRYLATER, Int32) Then

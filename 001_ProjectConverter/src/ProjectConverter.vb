@@ -149,7 +149,7 @@ Partial Class ProjectConverter
                 product = "QACPP"
             End If
 
-            If Not (product.Equals("QAC") Or product.Equals("QACPP")) And Not product.Equals("--ver") Then
+            If Not (product.Equals("QAC") Or product.Equals("QACPP")) And Not product.Equals("--VER") Then
                 WriteToConsole("Incorrect product name")
                 WriteToConsole("Return Code: 6")
                 product = ""

@@ -100,6 +100,7 @@ Public Class QAVSConfig
             If Not (dllLoc.EndsWith("\")) Then
                 dllLoc += "\"
             End If
+            VSObvitorEnv.QADllLoc = dllLoc
             defSettingsFile = QAConfigLoc + "qavs.cfg"
         Catch ex As Exception
             MessageBox.Show("Cannot load Configuration dialog!" + vbCrLf + ex.Message, My.Resources.vsMessage, MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -461,7 +462,7 @@ Public Class QAVSConfig
                             Me.LBMacroDef.Items.Add(delim(1).ToUpperInvariant)
                         End If
                     Else
-                        If (delim(0).Trim() = "-si") Or (delim(0).Trim() = "-systeminclude" And line.StartsWith("-si")) Then
+                        If (delim(0).Trim() = "-si") Or (delim(0).Trim() = "-systeminclude") Then
                             Me.LBInclPath.Items.Add(delim(1))
                         End If
 

@@ -294,7 +294,7 @@ Public Class CommandsQA
                     LogFile.WriteLog("End compiling files...")
 
                     Try
-                        qawPath = """" & VSObvitorEnv.QADllLoc & "bin\qaw.exe" & """"
+                        qawPath = VSObvitorEnv.QADllLoc & "bin\qaw.exe"
                         compOptions = """" & VsUtills.UserOptionsVia(qaproduct, False) & """"
                         viewAndMode = VsUtills.GetModeView(qaproduct, VsUtills.GetActiveVCProject("").ProjectFile)
                         cmdline = ""

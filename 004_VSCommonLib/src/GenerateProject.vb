@@ -22,7 +22,7 @@ Public Class GenerateProject
     Private Shared dlgRes As System.Windows.Forms.DialogResult = System.Windows.Forms.DialogResult.Yes
     Private Shared action As String
     ''' <summary>
-    ''' Quoted path to qaw.exe, set by ProjectDisplay and compared in OnProcessExit.
+    ''' Path to qaw.exe, set by ProjectDisplay and compared in OnProcessExit.
     ''' </summary>
     Private Shared qawFileName As String
     ''' <summary>
@@ -272,9 +272,9 @@ Public Class GenerateProject
         End If
         If Not action.Equals("GenerateProject") Then
 
-            ' qawFileName keeps its surrounding quotes and is assigned unchanged as FileName in
+            ' qawFileName is assigned unchanged as FileName in
             ' ProjectDisplay, so this comparison matches only the qaw process. The converter
-            ' started by StartCreateQAProject has an unquoted path.
+            ' started by StartCreateQAProject has another path.
             If proc.StartInfo.FileName = qawFileName Then
                 LogFile.WriteLog(proc.StartInfo.FileName)
                 ToolBar.mcbStopAnalysis.Enabled = False
@@ -369,7 +369,7 @@ Public Class GenerateProject
             Try
 
                 ' OnProcessExit reads this to recognise the qaw process.
-                qawFileName = ControlChars.Quote & VSObvitorEnv.QADllLoc & "bin\qaw.exe" & ControlChars.Quote
+                qawFileName = VSObvitorEnv.QADllLoc & "bin\qaw.exe"
                 Dim qaPrjDisplayPath As String = VSObvitorEnv.getProductPath(prodVar) & "bin\prjdsp"
                 Dim argtmp As String = ""
                 Dim argFile As String = ""
@@ -1188,7 +1188,7 @@ cleanup:
             If Not File.Exists(vcfgProp) Then
                 Dim vcFile As String = CStr(vcprojList(i))
                 Dim prjVCProject As VCProject =
-                                   VSProjectConverter.GetVCProject(cProjFileName:=vcFile)
+                                   VSProjectConverter.GetVCProject(vcFile)
                 VsUtills.VCProjectUserSettings(vcFile, product,
                        prjVCProject, vccfgName, False)
 

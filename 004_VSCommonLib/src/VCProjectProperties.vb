@@ -1,6 +1,6 @@
 Imports System.IO
 Imports System.Globalization
-Imports Microsoft.VisualStudio
+Imports VCProjectEngine = Microsoft.VisualStudio.VCProjectEngine
 Imports Microsoft.VisualStudio.VCProjectEngine
 Imports Microsoft.VisualStudio.CommandBars
 

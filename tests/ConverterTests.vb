@@ -1,0 +1,245 @@
+''' <summary>
+''' The three converters (ProjectConverter05/08/10) run as processes on a copy of tests/data. The user
+''' profile is laid out as SetUserProfile and SetDefaultCfg leave it: the shipped qavs.cfg per product
+''' (its output folder set) and the add-in init file under HOME/ELRIFEN/QAVS&lt;year&gt;.
+''' </summary>
+Public Class ConverterTests
+
+    Private Const LibsFolder As String = "Libs{6F1A0C21-3B7E-4C55-9D61-0A1B2C3D4E10}"
+
+    ''' <summary>A new folder holding a copy of tests/data, home/ (the profile for VS year) and qaout/.</summary>
+    Private Shared Function Prepare(ByVal year As String) As String
+        Dim dir As String = NewDir()
+        FileIO.FileSystem.CopyDirectory(DataDir, dir)
+        Dim profile As String = Path.Combine(dir, "home", "ELRIFEN", "QAVS" & year)
+        For Each product As String In {"QAC", "QACPP"}
+            ' The converter reads <profile>\<product as given>\qavs.cfg, so the folder carries that case.
+            FileIO.FileSystem.CopyDirectory(Path.Combine(BinDir, "..", product.ToLowerInvariant()), Path.Combine(profile, product))
+            Dim settings As New VSCommonLib.MySettings()
+            settings.Save_Config_Parameter("TBOutputPath.Text", Path.Combine(dir, "qaout"), Path.Combine(profile, product, "qavs.cfg"))
+        Next
+        FileIO.FileSystem.CopyFile(Path.Combine(BinDir, "QAVSAddin.ini"), Path.Combine(profile, "bin", "QAVSAddin.ini"))
+        Return dir
+    End Function
+
+    Private Shared Function Convert(ByVal year As String, ByVal dir As String, ByVal args As String) As RunResult
+        Return Run("ProjectConverter" & year.Substring(2) & ".exe", args, Path.Combine(dir, "home"), dir)
+    End Function
+
+    Private Shared Function ReadFile(ByVal ParamArray parts As String()) As String
+        Return File.ReadAllText(Path.Combine(parts))
+    End Function
+
+    ' ---- arguments, exit codes 1, 6, 2 and --ver
+
+    <Fact>
+    Public Sub NoArguments_PrintsUsage_Exit1()
+        Dim r As RunResult = Run("ProjectConverter08.exe", "", NewDir())
+        Assert.Equal(1, r.Code)
+        Assert.Contains("Usage:", r.Errors)
+        Assert.Contains("--ide <SolutionName>", r.Errors)
+        Assert.Contains("Return Code: 1", r.Errors)
+    End Sub
+
+    <Fact>
+    Public Sub UnknownProduct_Exit6()
+        Dim r As RunResult = Run("ProjectConverter05.exe", "QAX --vc a.vcproj", NewDir())
+        Assert.Equal(6, r.Code)
+        Assert.Contains("Incorrect product name", r.Errors)
+    End Sub
+
+    <Fact>
+    Public Sub ProductWithoutProject_Exit2()
+        Dim r As RunResult = Run("ProjectConverter10.exe", "QAC --vc missing.vcxproj", NewDir())
+        Assert.Equal(2, r.Code)
+        Assert.Contains("File does not exists or wrong path/name:", r.Errors)
+        Assert.Contains("VC project or a solution  must be defined.", r.Errors)
+        Assert.Contains("Usage:", r.Errors)
+    End Sub
+
+    <Theory>
+    <InlineData("2005")>
+    <InlineData("2008")>
+    <InlineData("2010")>
+    Public Sub Version_NamesTheVisualStudioYear(ByVal year As String)
+        Dim r As RunResult = Convert(year, NewDir(), "--ver")
+        Assert.Equal(0, r.Code)
+        Assert.Contains("Converts VC " & year & " Projects to QA C/C++ projects.", r.Errors)
+    End Sub
+
+    ' ---- --vc: settings file, log, project and personalities
+
+    <Fact>
+    Public Sub Vcproj_WritesProjectAndPersonalities()
+        Dim dir As String = Prepare("2008")
+        Dim r As RunResult = Convert("2008", dir, "QAC --vc sln/app/app.vcproj --vc sln/lib/lib.vcproj")
+        Assert.Equal(0, r.Code)
+        Assert.Contains("Project file: ", r.Errors)
+        Assert.True(File.Exists(Path.Combine(dir, "sln", "app", "app.vcproj.QACsettings")))
+        Assert.True(File.Exists(Path.Combine(dir, "qaout", "prjConv.log")))
+        Dim prj As String = ReadFile(dir, "qaout", "VCProjects_QAC", "VCProjects_QAC.prj")
+        Assert.StartsWith("VersionTag45", prj.TrimStart(ChrW(&HFEFF)))
+        Assert.Contains("FolderName=app" & Environment.NewLine, prj)
+        Assert.Contains(Path.Combine(dir, "sln", "app", "util.c"), prj)
+        Assert.Contains(Path.Combine(dir, "sln", "lib", "lib.c"), prj)
+        ' QAC's source filter is .c; util.c is excluded from the Release build.
+        Assert.DoesNotContain("main.cpp", prj)
+        Assert.Equal(1, prj.Split({"util.c"}, StringSplitOptions.None).Length - 1)
+        Dim pers As String = ReadFile(dir, "qaout", "VCProjects_QAC", "personalities", "app_Win32Debug.p_a")
+        Assert.Contains("-i """ & Path.Combine(dir, "sln", "app", "include") & """", pers, StringComparison.OrdinalIgnoreCase)
+        Assert.Contains("-i """ & Path.Combine(dir, "sln", "lib", "inc") & """", pers, StringComparison.OrdinalIgnoreCase)
+        Assert.Contains("-d ""_DEBUG""", pers)
+        Assert.Contains("-d ""UNICODE""", pers)
+        Assert.Contains("-d ""APP_RELEASE""", ReadFile(dir, "qaout", "VCProjects_QAC", "personalities", "app_Win32Release.p_a"))
+    End Sub
+
+    <Fact>
+    Public Sub Vcxproj_Converter10()
+        Dim dir As String = Prepare("2010")
+        Dim r As RunResult = Convert("2010", dir, "QACPP --vc vcx/tool.vcxproj")
+        Assert.Equal(0, r.Code)
+        Dim prj As String = ReadFile(dir, "qaout", "tool_QACPP", "tool_QACPP.prj")
+        Assert.Contains("FolderName=Win32Debug", prj)
+        Assert.Contains(Path.Combine(dir, "vcx", "tool.cpp"), prj)
+        Dim pers As String = ReadFile(dir, "qaout", "tool_QACPP", "personalities", "tool_Win32Debug.p_a")
+        Assert.Contains("-i """ & Path.Combine(dir, "vcx", "inc") & """", pers, StringComparison.OrdinalIgnoreCase)
+        Assert.Contains("-d ""TOOL_TRACE""", pers)
+    End Sub
+
+    ' ---- solutions through the Visual Studio stand-in
+
+    <Fact>
+    Public Sub Solution_WholeSolutionWithNestedFolder()
+        Dim dir As String = Prepare("2005")
+        Dim r As RunResult = Convert("2005", dir, "QAC --sln sln/samples.sln")
+        Assert.Equal(0, r.Code)
+        Dim prj As String = ReadFile(dir, "sln", "samples_Projects_QAC", "samples_Projects_QAC.prj")
+        Assert.Contains("FolderName=Libs" & Environment.NewLine & "SourcePath=", prj)
+        Assert.True(prj.IndexOf("FolderName=Libs") < prj.IndexOf("FolderName=lib" & Environment.NewLine))
+        Assert.Contains(Path.Combine(dir, "sln", "lib", "lib.c"), prj)
+        Assert.Contains(Path.Combine(dir, "vcx", "legacy.c"), prj)
+        Assert.True(File.Exists(Path.Combine(dir, "sln", "samples_Projects_QAC", "personalities", "lib_Win32Debug.p_a")))
+    End Sub
+
+    <Fact>
+    Public Sub IdeSolution_SolutionFolderOnly()
+        Dim dir As String = Prepare("2008")
+        Dim r As RunResult = Convert("2008", dir, "QAC --ide sln/samples.sln --sln """ & LibsFolder & """")
+        Assert.Equal(0, r.Code)
+        Dim prj As String = ReadFile(dir, "sln", "Libs_QAC", "Libs_QAC.prj")
+        Assert.Contains(Path.Combine(dir, "sln", "lib", "lib.c"), prj)
+        Assert.DoesNotContain("util.c", prj)
+    End Sub
+
+    <Fact>
+    Public Sub IdeSolution_WithVcProjects()
+        Dim dir As String = Prepare("2008")
+        Dim r As RunResult = Convert("2008", dir, "QAC --ide sln/samples.sln --vc sln/app/app.vcproj")
+        Assert.Equal(0, r.Code)
+        Dim prj As String = ReadFile(dir, "qaout", "app_QAC", "app_QAC.prj")
+        Assert.Contains(Path.Combine(dir, "sln", "app", "util.c"), prj)
+        Assert.DoesNotContain("lib.c", prj)
+    End Sub
+
+    <Fact>
+    Public Sub SolutionFolderWithoutSolution_Exit3()
+        Dim dir As String = Prepare("2008")
+        Dim r As RunResult = Convert("2008", dir, "QAC --sln """ & LibsFolder & """ --vc missing.vcproj")
+        Assert.Equal(3, r.Code)
+        Assert.Contains("No solution file could be found for the associated solution folders", r.Errors)
+    End Sub
+
+    ' ---- --file, --buildprj
+
+    <Fact>
+    Public Sub FileOption_WritesOnlyThePersonality_NeedsCfg()
+        Dim dir As String = Prepare("2010")
+        Dim r As RunResult = Convert("2010", dir, "QACPP --vc vcx/tool.vcxproj --cfg ""Release|Win32"" --file only.p_a")
+        Assert.Equal(0, r.Code)
+        Assert.Contains("Analyser personality was created: ", r.Errors)
+        Dim pers As String = ReadFile(dir, "only.p_a")
+        Assert.Contains("-d ""NDEBUG""", pers)
+        Assert.DoesNotContain("TOOL_TRACE", pers)
+        Assert.False(Directory.Exists(Path.Combine(dir, "qaout", "tool_QACPP")))
+
+        r = Convert("2010", dir, "QACPP --vc vcx/tool.vcxproj --file other.p_a")
+        Assert.Equal(4, r.Code)
+        Assert.Contains("--cfg option should be specified for --file option", r.Errors)
+    End Sub
+
+    <Fact>
+    Public Sub BuildPrj_BuildsInTheSolution_OrExit7()
+        Dim dir As String = Prepare("2008")
+        Dim r As RunResult = Convert("2008", dir, "QAC --vc sln/lib/lib.vcproj --buildprj")
+        Assert.Equal(7, r.Code)
+        Assert.Contains("Build unsuccessfull", r.Errors)
+
+        r = Convert("2008", dir, "QAC --sln sln/samples.sln --buildprj --cfg ""Debug|Win32""")
+        Assert.Equal(0, r.Code)
+        Assert.Contains("[VS build] Debug|Win32 lib", r.Output)
+        Assert.DoesNotContain("Win32Release", ReadFile(dir, "sln", "samples_Projects_QAC", "samples_Projects_QAC.prj"))
+    End Sub
+
+    ' ---- error codes of CreateQAProject
+
+    <Fact>
+    Public Sub UnknownConfiguration_Exit12()
+        Dim dir As String = Prepare("2008")
+        Dim r As RunResult = Convert("2008", dir, "QAC --vc sln/lib/lib.vcproj --cfg Profile")
+        Assert.Equal(12, r.Code)
+        Assert.Contains("One project, no configuration.", r.Errors)
+    End Sub
+
+    <Fact>
+    Public Sub ProjectThatDoesNotLoad_Exit13()
+        Dim dir As String = Prepare("2005")
+        File.WriteAllText(Path.Combine(dir, "broken.vcproj"), "not a project")
+        Dim r As RunResult = Convert("2005", dir, "QAC --vc broken.vcproj")
+        Assert.Equal(13, r.Code)
+        Assert.Contains("Cannot load the project specified: ", r.Errors)
+    End Sub
+
+    ' ---- options that change what is written
+
+    <Fact>
+    Public Sub Options_PlaceNameFilterAndPersonalityLines()
+        Dim dir As String = Prepare("2008")
+        File.WriteAllText(Path.Combine(dir, "add.via"), "-i extra" & vbCrLf)
+        Dim r As RunResult = Convert("2008", dir, "QACPP --vc sln/app/app.vcproj --cfg Debug --op out --name out/named/my.prj --ext "".cpp;.h"" --rop " &
+                                     "--tab 4 --id 2 --addopt add.via --sysinclude /sys/inc --mp m.p_s --cp c.p_c")
+        Assert.Equal(0, r.Code)
+        Dim prj As String = ReadFile(dir, "out", "named", "my.prj")
+        Assert.DoesNotContain("FolderName=Win32Release", prj)
+        Assert.Contains(Path.Combine(dir, "sln", "app", "include", "app.h"), prj)
+        Assert.Contains("FolderName=Header Files", prj)
+        Assert.Contains("SubsPers=" & Path.Combine(dir, "m.p_s"), prj)
+        Assert.Contains("CompPers=" & Path.Combine(dir, "c.p_c"), prj)
+        Dim pers As String = ReadFile(dir, "out", "my", "personalities", "app_Win32Debug.p_a")
+        Assert.StartsWith("-i """ & Path.Combine(dir, "sln", "app", "extra") & """", pers.TrimStart(ChrW(&HFEFF)))
+        Assert.Contains("-si ""/sys/inc""", pers)
+        Assert.Contains("-tab 4" & Environment.NewLine & "-layoutindentwidth 2", pers)
+    End Sub
+
+    <Fact>
+    Public Sub Pretok_AddsCreateAndUsePasses()
+        Dim dir As String = Prepare("2008")
+        Dim r As RunResult = Convert("2008", dir, "QACPP --vc sln/app/app.vcproj --pretok")
+        Assert.Equal(0, r.Code)
+        Dim prj As String = ReadFile(dir, "qaout", "app_QACPP", "app_QACPP.prj")
+        Assert.Contains("ProjectConfigFile=", prj)
+        Assert.Contains("FolderName=0_create_Win32Debug", prj)
+        Assert.Contains("FolderName=1_use_Win32Debug", prj)
+        Assert.Contains("-cpph", ReadFile(dir, "qaout", "app_QACPP", "personalities", "cpph.via"))
+        Assert.True(File.Exists(Path.Combine(dir, "qaout", "app_QACPP", "personalities", "app_Win32Debug_create.p_a")))
+    End Sub
+
+    <Fact>
+    Public Sub UserAnalyserPersonality_WritesNoPersonality()
+        Dim dir As String = Prepare("2010")
+        Dim r As RunResult = Convert("2010", dir, "QAC --vc vcx/tool.vcxproj --ap mine.p_a")
+        Assert.Equal(0, r.Code)
+        Assert.Contains("AnalPers=" & Path.Combine(dir, "mine.p_a"), ReadFile(dir, "qaout", "tool_QAC", "tool_QAC.prj"))
+        Assert.Empty(Directory.GetFiles(Path.Combine(dir, "qaout", "tool_QAC"), "*.p_a", SearchOption.AllDirectories))
+    End Sub
+
+End Class

@@ -1,0 +1,6 @@
+#include "app.h"
+
+int app_base(void)
+{
+    return 1;
+}

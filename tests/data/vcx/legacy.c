@@ -1,0 +1,6 @@
+#include "tool.h"
+
+int tool_legacy(void)
+{
+    return 0;
+}

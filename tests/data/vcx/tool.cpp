@@ -1,0 +1,6 @@
+#include "tool.h"
+
+int main()
+{
+    return tool_run();
+}
