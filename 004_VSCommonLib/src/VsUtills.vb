@@ -273,8 +273,8 @@ Public Class VsUtills
         Dim fileRes As String = ""
         Dim strPrjCnvPers As String = ""
         Dim settings As New VSCommonLib.MySettings()
-        Dim fileName As String = VSCommonLib.VSObvitorEnv.GetUserAppFolder + "temp\_QAConfigVS.temp.via"
-        Dim fileNamePrjCnv = VSCommonLib.VSObvitorEnv.GetUserAppFolder & "temp\_qavs.temp.p_a"
+        Dim fileName As String = VSCommonLib.VSObvitorEnv.GetUserAppFolder + "Temp\_QAConfigVS.temp.via"
+        Dim fileNamePrjCnv = VSCommonLib.VSObvitorEnv.GetUserAppFolder & "Temp\_qavs.temp.p_a"
 
         Try
 
@@ -2155,8 +2155,8 @@ Public Class VsUtills
         ' paths for source/dest QaAddin.xml file
         pathUserAddinInit = strUserPath + "bin\" + My.Resources.AddinInitFile
         pathUserCfgDlg = strUserPath + "bin\" + My.Resources.ConfigDialogFile
-        strQacPers = strUserPath + "qac\qavs.cfg"
-        strQacPPPers = strUserPath + "qacpp\qavs.cfg"
+        strQacPers = strUserPath + "QAC\qavs.cfg"
+        strQacPPPers = strUserPath + "QACPP\qavs.cfg"
 
 
         pathSourceCfgDlg = pathSourceAddinInit + "bin\" + My.Resources.ConfigDialogFile
@@ -2224,8 +2224,8 @@ Public Class VsUtills
 
             pathUserAddinInit = strAppPath + "bin\" + My.Resources.AddinInitFile
             pathUserCfgDlg = strAppPath + "bin\" + My.Resources.ConfigDialogFile
-            strQac = strAppPath + "qac\"
-            strQacpp = strAppPath + "qacpp\"
+            strQac = strAppPath + "QAC\"
+            strQacpp = strAppPath + "QACPP\"
 
             If System.IO.Directory.Exists(strAppPath) Then
 
@@ -2341,14 +2341,14 @@ Public Class VsUtills
             If applData Then
 
                 System.IO.Directory.CreateDirectory(strAppPath + "bin")
-                System.IO.Directory.CreateDirectory(strAppPath + "qac")
-                System.IO.Directory.CreateDirectory(strAppPath + "qacpp")
+                System.IO.Directory.CreateDirectory(strAppPath + "QAC")
+                System.IO.Directory.CreateDirectory(strAppPath + "QACPP")
                 System.IO.File.Copy(VSCommonLib.VSObvitorEnv.GetAddinInitFile, strAppPath + "bin\" + My.Resources.AddinInitFile)
                 System.IO.File.Copy(pathSourceAddinInit + "bin\" + My.Resources.ConfigDialogFile, strAppPath + "bin\" + My.Resources.ConfigDialogFile)
                 ' First run: the whole qac and qacpp folders are copied from the install location
                 ' into the new user profile.
-                My.Computer.FileSystem.CopyDirectory(pathSourceAddinInit + "qac", strAppPath + "qac")
-                My.Computer.FileSystem.CopyDirectory(pathSourceAddinInit + "qacpp", strAppPath + "qacpp")
+                My.Computer.FileSystem.CopyDirectory(pathSourceAddinInit + "qac", strAppPath + "QAC")
+                My.Computer.FileSystem.CopyDirectory(pathSourceAddinInit + "qacpp", strAppPath + "QACPP")
 
             End If
 

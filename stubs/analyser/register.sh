@@ -4,8 +4,7 @@
 # registers both products (QAC 8.2, QACPP 3.1) at that folder under HKLM as
 # VSObvitorEnv.GetListKeys/GetPathFromVer read them, sets the web browser command that
 # VSObvitorEnv.SetObvitorEnv reads (HKCR\HTTP\shell\open\command), and writes the analyser path and
-# version into the add-in's init file <add-in install>/bin/QAVSAddin.ini, as an installer would,
-# and gives the user profile folders under $HOME/ELRIFEN the second names the library uses for them.
+# version into the add-in's init file <add-in install>/bin/QAVSAddin.ini, as an installer would.
 # Usage: register.sh <installdir> [<add-in install folder, default out/>]
 # Mono keeps the registry in files: $MONO_REGISTRY_PATH, else /etc/mono/registry; one folder per
 # key, names in lower case (Mono lower-cases the names it opens), values in values.xml.
@@ -38,17 +37,6 @@ value "$store/LocalMachine/software/elrifen/qac/$qacver" Path "$install"
 value "$store/LocalMachine/software/elrifen/qacpp/$qacppver" Path "$install"
 # SetObvitorEnv keeps the command up to its first "." and adds "exe".
 value "$store/ClassesRoot/http/shell/open/command" "" '"/usr/bin/x-www-browser.exe" "%1"'
-
-# Windows file names ignore case, and the library names some folders of the user profile
-# <Documents>\ELRIFEN\QAVS<year>\ both ways (qac and QAC, qacpp and QACPP, Temp and temp): a link
-# gives each of them its second name.
-for year in 2005 2008 2010; do
-  user="$HOME/ELRIFEN/QAVS$year"
-  mkdir -p "$user"
-  for pair in qac:QAC qacpp:QACPP Temp:temp; do
-    [ -L "$user/${pair#*:}" ] || ln -s "${pair%:*}" "$user/${pair#*:}"
-  done
-done
 
 ini="$addin/bin/QAVSAddin.ini"
 setkey() { # <key> <value>: update the appSettings entry, or add it
