@@ -3,17 +3,16 @@
 ''' code): starts the Visual Studio stand-in, opens a solution, connects the library as an add-in
 ''' host does, selects items and presses a toolbar button or makes the library call of one job.
 ''' Usage: VSCommonLibExample &lt;solution.sln&gt; &lt;job&gt; [&lt;text or file&gt;] [&lt;item to select&gt;...]
-''' (the text or file only for output, log and personality; an item is "solution" or the name of a
-''' project, solution folder, filter or file).
+''' (the text or file only for output, log and personality, the Visual Studio year for profile;
+''' an item is "solution" or the name of a project, solution folder, filter or file).
 ''' </summary>
 Module Example
 
-    Private Const Version As String = "2008"
-
     Sub Main(ByVal args As String())
-        ' The IDE with the solution open, and the add-in's connection to it.
-        Dim dte As EnvDTE80.DTE2 = CType(CreateObject("VisualStudio.DTE.9.0"), EnvDTE80.DTE2)
-        dte.Solution.Open(args(0))
+        ' The IDE (Visual Studio 2008, or the year given to the profile job) starts and connects the
+        ' add-in; then the user opens the solution.
+        Dim Version As String = If(args(1) = "profile" And args.Length > 2, args(2), "2008")
+        Dim dte As EnvDTE80.DTE2 = CType(CreateObject("VisualStudio.DTE." & If(Version = "2005", "8.0", If(Version = "2010", "10.0", "9.0"))), EnvDTE80.DTE2)
         VsUtills.dteAddin = dte
         VsUtills.VsVersion = Version
         VsUtills.ProductName = Version
@@ -24,13 +23,14 @@ Module Example
         VsUtills.SetUserProfile()
         VSOutputMessages.InitializeErrorListProvider()
         ToolBar.Create()
+        dte.Solution.Open(args(0))
         Dim user As New Thread(AddressOf AnswerMessageBoxes)
         user.IsBackground = True
         user.Start()
 
         Dim job As String = args(1)
         Dim data As String = If(args.Length > 2, args(2), "")
-        Dim names As String() = args.Skip(If({"output", "log", "personality"}.Contains(job), 3, 2)).ToArray()
+        Dim names As String() = args.Skip(If({"output", "log", "personality", "profile"}.Contains(job), 3, 2)).ToArray()
         If names.Length > 0 Then
             dte.SelectedItems.Select(names.Select(Function(n) If(n = "solution", dte.Solution, Find(dte.Solution.Projects, n))).ToArray())
         End If

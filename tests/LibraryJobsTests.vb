@@ -62,7 +62,7 @@ Public Class LibraryJobsTests
         Dim ini As String = File.ReadAllText(Path.Combine(user, "bin", "QAVSAddin.ini"))
         Assert.Contains("key=""QACPath"" value=""" & qa & """", ini)
         Assert.Contains("key=""QAC++Version"" value=""3.1""", ini)
-        Assert.Contains("personalities\qaccmp08.p_c", File.ReadAllText(Path.Combine(user, "QAC", "qavs.cfg")))
+        Assert.Contains("personalities\qaccmp10.p_c", File.ReadAllText(Path.Combine(user, "QAC", "qavs.cfg")))
     End Sub
 
     <Fact>
@@ -157,7 +157,8 @@ Public Class LibraryJobsTests
         Dim output As String = Example("settings lib.c")
         Assert.Contains("VCProjectUserSettings: " & Path.Combine(data, "lib", "lib.vcproj.QACsettings"), output)
         Assert.Contains("GetModeView:  -disp ", output)
-        Assert.Contains("GetCompilerPersonality: " & qa & "\personalities\qaccmp08.p_c", output)
+        Assert.Contains("GetCompilerPersonality: " & qa & "\personalities\qaccmp10.p_c", output)
+        Assert.Contains("personalities\qaccmp08.p_c", File.ReadAllText(Path.Combine(data, "lib", "lib.vcproj.QACsettings")))
     End Sub
 
     <Fact>
