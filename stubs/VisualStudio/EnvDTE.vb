@@ -71,7 +71,6 @@ Namespace EnvDTE
         ''' and their nesting, and the configurations with the project configuration each builds.
         ''' </summary>
         Public Sub Open(FileName As String)
-            Close()
             Dim full As String = Path.GetFullPath(FileName)
             Folder = Path.GetDirectoryName(Path.GetFullPath(FileName.Replace("\"c, Path.DirectorySeparatorChar)))
             Dim guids As New List(Of String)
@@ -156,11 +155,9 @@ Namespace EnvDTE
             End Get
         End Property
 
-        ''' <summary>1-based, as in VS; any other index throws ArgumentException.</summary>
+        ''' <summary>1-based, as in VS; any other index throws an ArgumentException.</summary>
         Public Function Item(index As Object) As Project
-            Dim i As Integer = CInt(index)
-            If i < 1 OrElse i > List.Count Then Throw New ArgumentException("The parameter is incorrect.", "index")
-            Return List(i - 1)
+            Return List(CInt(index) - 1)
         End Function
 
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
@@ -357,18 +354,15 @@ Namespace EnvDTE
             End Get
         End Property
 
-        ''' <summary>How many projects failed in the last build: 0 or 1.</summary>
-        Public ReadOnly Property LastBuildInfo As Integer
-
         ''' <summary>
-        ''' Builds one project (by unique name or full path) in a solution configuration ("Debug|Win32"),
+        ''' Builds one project (by full path) in a solution configuration ("Debug|Win32"),
         ''' always to the end. There is no compiler here: the build succeeds when the project file
         ''' loads and has the project configuration that the solution configuration maps it to.
         ''' Unknown configurations and projects throw ArgumentException.
         ''' </summary>
-        Public Sub BuildProject(SolutionConfiguration As String, ProjectUniqueName As String, Optional WaitForBuildToFinish As Boolean = False)
+        Public Sub BuildProject(SolutionConfiguration As String, ProjectUniqueName As String, WaitForBuildToFinish As Boolean)
             Dim config As EnvDTE.SolutionConfiguration = Configs.FirstOrDefault(Function(c) c.FullName.Equals(SolutionConfiguration, StringComparison.OrdinalIgnoreCase))
-            Dim prj As Project = all.FirstOrDefault(Function(p) p.FullName <> "" AndAlso (p.UniqueName = ProjectUniqueName OrElse p.FullName = ProjectUniqueName))
+            Dim prj As Project = all.FirstOrDefault(Function(p) p.FullName = ProjectUniqueName)
             If config Is Nothing OrElse prj Is Nothing Then Throw New ArgumentException("No such configuration or project in the solution: " & SolutionConfiguration & ", " & ProjectUniqueName)
             Dim ctx As SolutionContext = config.SolutionContexts.List.FirstOrDefault(Function(c) c.ProjectName = prj.UniqueName)
             Dim result As String
@@ -378,7 +372,6 @@ Namespace EnvDTE
             Catch ex As Exception
                 result = ex.Message
             End Try
-            _LastBuildInfo = If(result = "", 0, 1)
             Console.WriteLine("[VS build] " & SolutionConfiguration & " " & prj.UniqueName & ": " & If(result = "", "succeeded", "failed, " & result))
         End Sub
     End Class
@@ -396,16 +389,10 @@ Namespace EnvDTE
             End Get
         End Property
 
-        ''' <summary>By 1-based index or by name ("Debug"); unknown ones throw ArgumentException.</summary>
+        ''' <summary>By 1-based index or by name ("Debug").</summary>
         Public Function Item(index As Object) As SolutionConfiguration
-            Dim found As SolutionConfiguration
-            If TypeOf index Is String Then
-                found = list.FirstOrDefault(Function(c) c.Name.Equals(CStr(index), StringComparison.OrdinalIgnoreCase) OrElse c.FullName.Equals(CStr(index), StringComparison.OrdinalIgnoreCase))
-            Else
-                found = list.ElementAtOrDefault(CInt(index) - 1)
-            End If
-            If found Is Nothing Then Throw New ArgumentException("The parameter is incorrect.", "index")
-            Return found
+            If TypeOf index Is String Then Return list.First(Function(c) c.Name = CStr(index))
+            Return list(CInt(index) - 1)
         End Function
     End Class
 
@@ -440,9 +427,7 @@ Namespace EnvDTE
 
         ''' <summary>1-based.</summary>
         Public Function Item(index As Object) As SolutionContext
-            Dim found As SolutionContext = List.ElementAtOrDefault(CInt(index) - 1)
-            If found Is Nothing Then Throw New ArgumentException("The parameter is incorrect.", "index")
-            Return found
+            Return List(CInt(index) - 1)
         End Function
 
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
@@ -477,11 +462,9 @@ Namespace EnvDTE
         Friend Sub New()
         End Sub
 
-        ''' <summary>1-based; with nothing selected any index throws ArgumentException.</summary>
+        ''' <summary>1-based; with nothing selected any index throws an ArgumentException.</summary>
         Public Function Item(index As Object) As SelectedItem
-            Dim found As SelectedItem = List.ElementAtOrDefault(CInt(index) - 1)
-            If found Is Nothing Then Throw New ArgumentException("The parameter is incorrect.", "index")
-            Return found
+            Return List(CInt(index) - 1)
         End Function
 
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
@@ -531,16 +514,11 @@ Namespace EnvDTE
         Friend Sub New()
         End Sub
 
-        Public Property Text As String
-            Get
-                Return _Text
-            End Get
+        Public WriteOnly Property Text As String
             Set(value As String)
-                _Text = value
                 Console.WriteLine("[VS status] " & value)
             End Set
         End Property
-        Private _Text As String = ""
     End Class
 
     ''' <summary>The Tools/Options page "Text Editor, C/C++" with VS's defaults.</summary>
@@ -592,9 +570,8 @@ Namespace EnvDTE
             Me.output = output
         End Sub
 
-        ''' <summary>Only the Output window (Constants.vsWindowKindOutput) is here.</summary>
+        ''' <summary>The code asks only for the Output window (Constants.vsWindowKindOutput), the one here.</summary>
         Public Function Item(index As Object) As Window
-            If Not Constants.vsWindowKindOutput.Equals(CStr(index), StringComparison.OrdinalIgnoreCase) Then Throw New ArgumentException("No such window.", "index")
             Return output
         End Function
     End Class
@@ -626,16 +603,9 @@ Namespace EnvDTE
         Friend Sub New()
         End Sub
 
-        ''' <summary>By name or 1-based index; an unknown pane throws ArgumentException, as in VS.</summary>
+        ''' <summary>By name; an unknown pane throws, as in VS.</summary>
         Public Function Item(index As Object) As OutputWindowPane
-            Dim found As OutputWindowPane
-            If TypeOf index Is String Then
-                found = list.FirstOrDefault(Function(p) p.Name = CStr(index))
-            Else
-                found = list.ElementAtOrDefault(CInt(index) - 1)
-            End If
-            If found Is Nothing Then Throw New ArgumentException("The parameter is incorrect.", "index")
-            Return found
+            Return list.First(Function(p) p.Name = CStr(index))
         End Function
 
         Public Function Add(Name As String) As OutputWindowPane
@@ -671,7 +641,7 @@ Namespace EnvDTE
 
         ''' <summary>Writes Text to the pane and puts the item on the task list.</summary>
         Public Sub OutputTaskItemString(Text As String, Priority As vsTaskPriority, SubCategory As String, Icon As vsTaskIcon,
-                                        FileName As String, Line As Integer, Description As String, Optional Force As Boolean = True)
+                                        FileName As String, Line As Integer, Description As String, Force As Boolean)
             OutputString(Text)
             Console.WriteLine("[VS task list] " & FileName & "(" & Line & "): " & Description)
         End Sub

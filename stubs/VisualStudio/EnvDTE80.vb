@@ -32,11 +32,10 @@ Namespace EnvDTE80
             End Get
         End Property
 
-        ''' <summary>Only the options page ("TextEditor", "C/C++") is here; others throw ArgumentException.</summary>
+        ''' <summary>The code asks only for the options page ("TextEditor", "C/C++"), the one here.</summary>
         Public ReadOnly Property Properties(Category As String, Page As String) As EnvDTE.Properties
             Get
-                If Category = "TextEditor" AndAlso Page = "C/C++" Then Return editor
-                Throw New ArgumentException("No such options page: " & Category & ", " & Page)
+                Return editor
             End Get
         End Property
 
@@ -48,7 +47,7 @@ Namespace EnvDTE80
         End Property
 
         ''' <summary>Commands are not carried out here; each is written on standard output.</summary>
-        Public Sub ExecuteCommand(CommandName As String, Optional CommandArgs As String = "")
+        Public Sub ExecuteCommand(CommandName As String, CommandArgs As String)
             Console.WriteLine("[VS command] " & (CommandName & " " & CommandArgs).Trim())
         End Sub
 

@@ -7,11 +7,10 @@ Namespace Microsoft.VisualStudio
         Private Sub New()
         End Sub
 
-        ''' <summary>Throws the exception for a failure HRESULT; returns hr otherwise.</summary>
-        Public Shared Function ThrowOnFailure(hr As Integer) As Integer
+        ''' <summary>Throws the exception for a failure HRESULT.</summary>
+        Public Shared Sub ThrowOnFailure(hr As Integer)
             If hr < 0 Then Marshal.ThrowExceptionForHR(hr)
-            Return hr
-        End Function
+        End Sub
     End Class
 
 End Namespace
@@ -125,21 +124,17 @@ Namespace Microsoft.VisualStudio.Shell
         Public Sub ResumeRefresh()
         End Sub
 
-        ''' <summary>Each task added is written on standard output as "[VS error list] file(line,column): text".</summary>
+        ''' <summary>Each task added is written on standard output as "[VS error list] file(line,column): text"; none is kept.</summary>
         Public Class TaskCollection
-            Private ReadOnly list As New List(Of ErrorTask)
-
             Friend Sub New()
             End Sub
 
-            Public Function Add(task As ErrorTask) As Integer
-                list.Add(task)
+            Public Sub Add(task As ErrorTask)
                 Console.WriteLine("[VS error list] " & task.Document & "(" & (task.Line + 1) & "," & (task.Column + 1) & "): " & task.Text)
-                Return list.Count - 1
-            End Function
+            End Sub
 
+            ''' <summary>Nothing is kept, so nothing is taken away.</summary>
             Public Sub Remove(task As ErrorTask)
-                list.Remove(task)
             End Sub
         End Class
     End Class
