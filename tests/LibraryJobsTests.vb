@@ -32,22 +32,10 @@ Public Class LibraryJobsTests
     End Function
 
     Private Function Start(ByVal program As String, ByVal args As String) As String
-        Dim info As New ProcessStartInfo(program, args)
-        info.UseShellExecute = False
-        info.RedirectStandardOutput = True
-        info.RedirectStandardError = True
-        info.WorkingDirectory = dir
-        info.EnvironmentVariables("HOME") = Path.Combine(dir, "home")
-        info.EnvironmentVariables("TEMP") = dir
-        info.EnvironmentVariables("MONO_IOMAP") = "all"
-        info.EnvironmentVariables("MONO_REGISTRY_PATH") = Path.Combine(dir, "registry")
-        info.EnvironmentVariables("MONO_PATH") = Path.Combine(dir, "addin", "bin")
-        Using p As Process = Process.Start(info)
-            Dim output = p.StandardOutput.ReadToEndAsync()
-            Dim errors = p.StandardError.ReadToEndAsync()
-            If Not p.WaitForExit(120000) Then p.Kill()
-            Return output.Result & errors.Result
-        End Using
+        Dim r As RunResult = TestSupport.Start(program, args, dir, New Dictionary(Of String, String) From {
+            {"HOME", Path.Combine(dir, "home")}, {"TEMP", dir}, {"MONO_REGISTRY_PATH", Path.Combine(dir, "registry")},
+            {"MONO_PATH", Path.Combine(dir, "addin", "bin")}})
+        Return r.Output & r.Errors
     End Function
 
     ''' <summary>Appends a line longer than 80 characters to a sample file; returns its message position.</summary>

@@ -46,15 +46,7 @@ Public Class QAVSConfigTests
     End Sub
 
     Private Sub Run(ByVal program As String, ByVal args As String)
-        Dim info As New ProcessStartInfo(program, args)
-        info.UseShellExecute = False
-        info.RedirectStandardOutput = True
-        info.EnvironmentVariables("HOME") = home
-        info.EnvironmentVariables("MONO_REGISTRY_PATH") = Path.Combine(dir, "registry")
-        Using p As Process = Process.Start(info)
-            p.StandardOutput.ReadToEnd()
-            p.WaitForExit()
-        End Using
+        TestSupport.Start(program, args, dir, New Dictionary(Of String, String) From {{"HOME", home}, {"MONO_REGISTRY_PATH", Path.Combine(dir, "registry")}})
     End Sub
 
     ''' <summary>Starts the dialog with these arguments ({addin} stands for the add-in install).</summary>

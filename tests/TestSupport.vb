@@ -23,13 +23,20 @@ Public Module TestSupport
 
     ''' <summary>Runs out/bin/exe with the arguments under mono, HOME set to home.</summary>
     Public Function Run(ByVal exe As String, ByVal args As String, ByVal home As String, Optional ByVal workDir As String = Nothing) As RunResult
-        Dim info As New ProcessStartInfo("mono", """" & Path.Combine(BinDir, exe) & """ " & args)
+        Return Start("mono", """" & Path.Combine(BinDir, exe) & """ " & args, If(workDir, home), New Dictionary(Of String, String) From {{"HOME", home}})
+    End Function
+
+    ''' <summary>Runs program with the arguments in workDir, with MONO_IOMAP=all and these environment variables.</summary>
+    Public Function Start(ByVal program As String, ByVal args As String, ByVal workDir As String, ByVal env As Dictionary(Of String, String)) As RunResult
+        Dim info As New ProcessStartInfo(program, args)
         info.UseShellExecute = False
         info.RedirectStandardOutput = True
         info.RedirectStandardError = True
-        info.WorkingDirectory = If(workDir, home)
-        info.EnvironmentVariables("HOME") = home
+        info.WorkingDirectory = workDir
         info.EnvironmentVariables("MONO_IOMAP") = "all"
+        For Each pair As KeyValuePair(Of String, String) In env
+            info.EnvironmentVariables(pair.Key) = pair.Value
+        Next
         Using p As Process = Process.Start(info)
             Dim errTask = p.StandardError.ReadToEndAsync()
             Dim result As New RunResult
