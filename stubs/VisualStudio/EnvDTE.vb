@@ -42,7 +42,6 @@ Namespace EnvDTE
 #Region "Solution"
     Public Class _Solution
         Friend ReadOnly Dte As EnvDTE80.DTE2
-        Friend ReadOnly ProjectList As New Projects
         ''' <summary>The folder of the .sln, for $(SolutionDir).</summary>
         Friend Folder As String = ""
         Private ReadOnly all As New List(Of Project)
@@ -60,11 +59,7 @@ Namespace EnvDTE
         Public ReadOnly Property SolutionBuild As SolutionBuild
 
         ''' <summary>The top-level projects and solution folders.</summary>
-        Public ReadOnly Property Projects As Projects
-            Get
-                Return ProjectList
-            End Get
-        End Property
+        Public ReadOnly Property Projects As New Projects
 
         ''' <summary>
         ''' Reads a .sln: its projects (VC projects loaded through the project engine), solution folders
@@ -107,11 +102,11 @@ Namespace EnvDTE
                 Dim child As Integer = guids.FindIndex(Function(g) g.Equals(pair(0), StringComparison.OrdinalIgnoreCase))
                 Dim parent As Integer = guids.FindIndex(Function(g) g.Equals(pair(1), StringComparison.OrdinalIgnoreCase))
                 If child >= 0 AndAlso parent >= 0 Then
-                    all(parent).Items.List.Add(New ProjectItem(all(parent), all(child)))
+                    all(parent).ProjectItems.List.Add(New ProjectItem(all(parent), all(child)))
                     children.Add(all(child))
                 End If
             Next
-            ProjectList.List.AddRange(all.Where(Function(prj) Not children.Contains(prj)))
+            Projects.List.AddRange(all.Where(Function(prj) Not children.Contains(prj)))
             For Each c As String In configs
                 Dim contexts As New SolutionContexts
                 For i As Integer = 0 To all.Count - 1
@@ -127,7 +122,7 @@ Namespace EnvDTE
 
         Public Sub Close(Optional SaveFirst As Boolean = False)
             all.Clear()
-            ProjectList.List.Clear()
+            Projects.List.Clear()
             SolutionBuild.Configs.Clear()
             _FullName = ""
         End Sub
@@ -141,13 +136,13 @@ Namespace EnvDTE
         End Sub
     End Class
 
-    Public Class Projects
+    ''' <summary>
+    ''' Not a Visual Studio type: the 1-based list behind Projects, SolutionContexts and SelectedItems.
+    ''' </summary>
+    Public MustInherit Class OneBasedList(Of T)
         Implements IEnumerable
 
-        Friend ReadOnly List As New List(Of Project)
-
-        Friend Sub New()
-        End Sub
+        Friend ReadOnly List As New List(Of T)
 
         Public ReadOnly Property Count As Integer
             Get
@@ -156,7 +151,7 @@ Namespace EnvDTE
         End Property
 
         ''' <summary>1-based, as in VS; any other index throws an ArgumentException.</summary>
-        Public Function Item(index As Object) As Project
+        Public Function Item(index As Object) As T
             Return List(CInt(index) - 1)
         End Function
 
@@ -165,15 +160,21 @@ Namespace EnvDTE
         End Function
     End Class
 
+    Public Class Projects
+        Inherits OneBasedList(Of Project)
+
+        Friend Sub New()
+        End Sub
+    End Class
+
     ''' <summary>A project or solution folder of the open solution.</summary>
     Public Class Project
         Friend ReadOnly Solution As _Solution
-        Friend ReadOnly Items As ProjectItems
 
         Friend Sub New(solution As _Solution, typeGuid As String, name As String, uniqueName As String, isFolder As Boolean, slnFolder As String)
             Me.Solution = solution
             Me.Name = name
-            Items = New ProjectItems(Me)
+            ProjectItems = New ProjectItems(Me)
             If isFolder Then
                 ' A solution folder: VS's Kind, no file, "Name{GUID}" as unique name. VS gives a
                 ' SolutionFolder object, which the code only tests against Nothing: here it is the folder.
@@ -192,7 +193,7 @@ Namespace EnvDTE
                     vc.DteProject = Me
                     _Object = vc
                     For Each item As VCProjectItem In vc.ItemList
-                        Items.List.Add(New ProjectItem(Me, item))
+                        ProjectItems.List.Add(New ProjectItem(Me, item))
                     Next
                 Catch ex As Exception
                     Console.WriteLine("[VS solution] cannot load " & uniqueName & ": " & ex.Message)
@@ -221,10 +222,6 @@ Namespace EnvDTE
         End Property
 
         Public ReadOnly Property ProjectItems As ProjectItems
-            Get
-                Return Items
-            End Get
-        End Property
 
         ''' <summary>Only a loaded VC project has configurations.</summary>
         Public ReadOnly Property ConfigurationManager As ConfigurationManager
@@ -412,27 +409,10 @@ Namespace EnvDTE
     End Class
 
     Public Class SolutionContexts
-        Implements IEnumerable
-
-        Friend ReadOnly List As New List(Of SolutionContext)
+        Inherits OneBasedList(Of SolutionContext)
 
         Friend Sub New()
         End Sub
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return List.Count
-            End Get
-        End Property
-
-        ''' <summary>1-based.</summary>
-        Public Function Item(index As Object) As SolutionContext
-            Return List(CInt(index) - 1)
-        End Function
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return List.GetEnumerator()
-        End Function
     End Class
 
     ''' <summary>What one solution configuration does with one project.</summary>
@@ -455,21 +435,10 @@ Namespace EnvDTE
 
 #Region "Selection"
     Public Class SelectedItems
-        Implements IEnumerable
-
-        Friend ReadOnly List As New List(Of SelectedItem)
+        Inherits OneBasedList(Of SelectedItem)
 
         Friend Sub New()
         End Sub
-
-        ''' <summary>1-based; with nothing selected any index throws an ArgumentException.</summary>
-        Public Function Item(index As Object) As SelectedItem
-            Return List(CInt(index) - 1)
-        End Function
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return List.GetEnumerator()
-        End Function
 
         ''' <summary>
         ''' For the host, the user's click in Solution Explorer: selects these nodes in place of the
