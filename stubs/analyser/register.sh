@@ -39,12 +39,8 @@ value "$store/LocalMachine/software/elrifen/qacpp/$qacppver" Path "$install"
 value "$store/ClassesRoot/http/shell/open/command" "" '"/usr/bin/x-www-browser.exe" "%1"'
 
 ini="$addin/bin/QAVSAddin.ini"
-setkey() { # <key> <value>: update the appSettings entry, or add it
-  if grep -q "key=\"$1\"" "$ini"; then
-    sed -i "s|<add key=\"$1\" value=\"[^\"]*\"|<add key=\"$1\" value=\"$2\"|" "$ini"
-  else
-    sed -i "s|</appSettings>|  <add key=\"$1\" value=\"$2\" />\n  </appSettings>|" "$ini"
-  fi
+setkey() { # <key> <value>: the shipped init file holds every key, with an empty value
+  sed -i "s|<add key=\"$1\" value=\"[^\"]*\"|<add key=\"$1\" value=\"$2\"|" "$ini"
 }
 setkey QACPath "$install"
 setkey QACVersion "$qacver"
