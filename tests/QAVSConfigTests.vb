@@ -81,15 +81,7 @@ Public Class QAVSConfigTests
     End Function
 
     Private Shared Function X(ByVal args As String) As String
-        Dim info As New ProcessStartInfo("xdotool", args)
-        info.UseShellExecute = False
-        info.RedirectStandardOutput = True
-        info.RedirectStandardError = True
-        Using p As Process = Process.Start(info)
-            Dim output As String = p.StandardOutput.ReadToEnd()
-            p.WaitForExit()
-            Return output.Trim()
-        End Using
+        Return TestSupport.Start("xdotool", args, Path.GetTempPath(), New Dictionary(Of String, String)).Output.Trim()
     End Function
 
     ''' <summary>The id of the shown window with exactly this name, or Nothing.</summary>
