@@ -8,6 +8,7 @@ Partial Public Class ExceptionReportingDialog
 
     Private Sub New()
         MyBase.New()
+        InitializeComponent()
     End Sub
 
     Public Sub New(e As Exception, ByVal wasAutoClick As Boolean)
