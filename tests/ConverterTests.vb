@@ -96,7 +96,8 @@ Public Class ConverterTests
     <Fact>
     Public Sub Vcxproj_Converter10()
         Dim dir As String = Prepare("2010")
-        Dim r As RunResult = Convert("2010", dir, "QACPP --vc vcx/tool.vcxproj")
+        ' qac++ is taken as QACPP.
+        Dim r As RunResult = Convert("2010", dir, "qac++ --vc vcx/tool.vcxproj")
         Assert.Equal(0, r.Code)
         Dim prj As String = ReadFile(dir, "qaout", "tool_QACPP", "tool_QACPP.prj")
         Assert.Contains("FolderName=Win32Debug", prj)
@@ -139,6 +140,20 @@ Public Class ConverterTests
         Dim prj As String = ReadFile(dir, "qaout", "app_QAC", "app_QAC.prj")
         Assert.Contains(Path.Combine(dir, "sln", "app", "util.c"), prj)
         Assert.DoesNotContain("lib.c", prj)
+
+        ' Several projects of the --ide solution are named after it.
+        r = Convert("2008", dir, "QAC --ide sln/samples.sln --vc sln/app/app.vcproj --vc sln/lib/lib.vcproj")
+        Assert.Equal(0, r.Code)
+        Assert.True(File.Exists(Path.Combine(dir, "qaout", "samples_Projects_QAC", "samples_Projects_QAC.prj")))
+    End Sub
+
+    <Fact>
+    Public Sub VcprojAfterSolutionRun_SettingsWithoutOutputPath_UsesProjectFolder()
+        Dim dir As String = Prepare("2008")
+        Assert.Equal(0, Convert("2008", dir, "QACPP --sln sln/samples.sln").Code)
+        Dim r As RunResult = Convert("2008", dir, "QACPP --vc sln/app/app.vcproj")
+        Assert.Equal(0, r.Code)
+        Assert.True(File.Exists(Path.Combine(dir, "sln", "app", "app_QACPP", "app_QACPP.prj")))
     End Sub
 
     <Fact>
@@ -218,6 +233,14 @@ Public Class ConverterTests
         Assert.StartsWith("-i """ & Path.Combine(dir, "sln", "app", "extra") & """", pers.TrimStart(ChrW(&HFEFF)))
         Assert.Contains("-si ""/sys/inc""", pers)
         Assert.Contains("-tab 4" & Environment.NewLine & "-layoutindentwidth 2", pers)
+    End Sub
+
+    <Fact>
+    Public Sub BareName_GoesUnderTheOutputFolder()
+        Dim dir As String = Prepare("2005")
+        Dim r As RunResult = Convert("2005", dir, "QAC --vc sln/app/app.vcproj --op out --name MyQa")
+        Assert.Equal(0, r.Code)
+        Assert.Contains(Path.Combine(dir, "sln", "app", "util.c"), ReadFile(dir, "out", "MyQa.prj"))
     End Sub
 
     <Fact>

@@ -475,7 +475,7 @@ Partial Class ProjectConverter
                 args(argIndex).ToUpper(System.Globalization.CultureInfo.InvariantCulture) = "QAC++") _
                 And product_defined = False Then
 
-                product = args(argIndex).ToUpper(System.Globalization.CultureInfo.InvariantCulture)
+                product = args(argIndex).ToUpper(System.Globalization.CultureInfo.InvariantCulture).Replace("QAC++", "QACPP")
                 product_defined = True
 
             ElseIf args(argIndex) = "--mp" Then
@@ -604,7 +604,7 @@ Partial Class ProjectConverter
                 argIndex = argIndex + 1
             ElseIf args(argIndex) = "--name" Then
 
-                qaPrjName = System.IO.Path.GetFullPath(args(argIndex + 1))
+                qaPrjName = args(argIndex + 1)
                 argIndex = argIndex + 1
 
             ElseIf args(argIndex) = "--ide" Then

@@ -124,7 +124,7 @@ Partial Friend Class ProjectConverter
             ' which ignores them.
             If (args(index).ToUpper(System.Globalization.CultureInfo.InvariantCulture) = "QAC" Or args(index).ToUpper(System.Globalization.CultureInfo.InvariantCulture) = "QACPP" Or
             args(index).ToUpper(System.Globalization.CultureInfo.InvariantCulture) = "QAC++") And productOK = False Then
-                product = args(index).ToUpper(System.Globalization.CultureInfo.InvariantCulture)
+                product = args(index).ToUpper(System.Globalization.CultureInfo.InvariantCulture).Replace("QAC++", "QACPP")
                 productOK = True
             Else
                 ' Option names are matched case-sensitively, and unknown arguments are
@@ -212,7 +212,7 @@ Partial Friend Class ProjectConverter
                         sysIncludeDir = args(index + 1)
                         index += 1
                     Case "--name"
-                        qaPrjName = IO.Path.GetFullPath(args(index + 1))
+                        qaPrjName = args(index + 1)
                         index += 1
                     Case "--ide"
                         ideSolName = IO.Path.GetFullPath(args(index + 1))

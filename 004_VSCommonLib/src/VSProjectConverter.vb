@@ -159,18 +159,18 @@ Public Class VSProjectConverter
         '' sysIncludeDirStr variable
         sysIncludeDir = sysIncludeDirStr
 
-        '' qaPrjNameStr
-        If String.IsNullOrEmpty(qaPrjNameStr) Then
-            ' GetQAProjectName reads vcsolutionName, vcprojList, argvcprojList, destPath, product
-            ' and onlyVSPers, so it must stay below the assignments of those fields. It may also
-            ' create the project folder on disk.
-            qaProjectName = GetQAProjectName("")
-        Else
-            qaProjectName = qaPrjNameStr
-        End If
-
         '' ide solution name variable
         ideSolName = ideSolNameStr
+
+        '' qaPrjNameStr
+        If String.IsNullOrEmpty(qaPrjNameStr) Then
+            ' GetQAProjectName reads vcsolutionName, vcprojList, argvcprojList, destPath, product,
+            ' onlyVSPers and ideSolName, so it must stay below the assignments of those fields. It
+            ' may also create the project folder on disk.
+            qaProjectName = GetQAProjectName("")
+        Else
+            qaProjectName = GetQAProjectName(qaPrjNameStr)
+        End If
     End Sub
 
 #End Region
@@ -565,7 +565,8 @@ Public Class VSProjectConverter
                 Dim settingsFile As String = projName & "." & product & "settings"
                 If System.IO.File.Exists(settingsFile) Then
                     destPath = GetOptionSettingsFile(settingsFile, "TBOutputPath.Text")
-                Else
+                End If
+                If String.IsNullOrEmpty(destPath) Then
                     If Not String.IsNullOrEmpty(qaPrjRes) Then
                         destPath = System.IO.Path.GetDirectoryName(System.IO.Path.GetFullPath(qaPrjRes))
                     Else
@@ -584,8 +585,8 @@ Public Class VSProjectConverter
                         destPath = System.IO.Path.GetDirectoryName(System.IO.Path.GetFullPath(sln.FullName))
                     End If
                 Else                                                '' in case -vcp option is invoked.
-                    ' The recursive call fills destPath from the first listed project and adds the
-                    ' trailing backslash, so the steps below find it already set.
+                    ' Reached only without projName: the recursive call fills destPath from the first
+                    ' listed project and adds the trailing backslash, so the steps below find it set.
                     SetDestPath(System.IO.Path.GetFullPath(vcprojList(0).ToString))
                 End If
             End If

@@ -384,7 +384,7 @@ Partial Class ProjectConverter
                 args(i).ToUpper(CultureInfo.InvariantCulture) = "QAC++") And _
                  Not fileNameOK) Then
 
-                product = args(i).ToUpper(CultureInfo.InvariantCulture)
+                product = args(i).ToUpper(CultureInfo.InvariantCulture).Replace("QAC++", "QACPP")
                 fileNameOK = True
             Else
                 Select Case args(i)
@@ -473,7 +473,7 @@ Partial Class ProjectConverter
                         sysIncludeDir = args(i + 1)
                         i = i + 1
                     Case "--name"
-                        qaPrjName = Path.GetFullPath(args(i + 1))
+                        qaPrjName = args(i + 1)
                         i = i + 1
 
                     Case "--ide"
