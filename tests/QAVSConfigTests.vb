@@ -59,6 +59,7 @@ Public Class QAVSConfigTests
         info.EnvironmentVariables("HOME") = home
         info.EnvironmentVariables("MONO_IOMAP") = "all"
         info.EnvironmentVariables("MONO_REGISTRY_PATH") = Path.Combine(dir, "registry")
+        info.EnvironmentVariables("PATH") = Path.Combine(RootDir, "stubs", "wordpad") & ":" & Environment.GetEnvironmentVariable("PATH")
         dialog = Process.Start(info)
         AddHandler dialog.OutputDataReceived, Sub(s, e)
                                                   SyncLock trace
@@ -201,8 +202,9 @@ Public Class QAVSConfigTests
     <Fact>
     Public Sub Ok_SavesTheProjectFileAndProductWideChoicesAndTheVersion()
         Dim project As String = Path.Combine(dir, "proj")
-        Dim pcf As String = Path.Combine(project, "App.vcproj.qacsettings")
-        Dim other As String = Path.Combine(project, "App.vcproj.qacppsettings")
+        ' Named as the converter names them.
+        Dim pcf As String = Path.Combine(project, "App.vcproj.QACsettings")
+        Dim other As String = Path.Combine(project, "App.vcproj.QACPPsettings")
         Dim settings As New VSCommonLib.MySettings()
         Directory.CreateDirectory(project)
         For Each entry As String() In {({"ConfigurationQA.Text", "App - QA C"}), ({"TBCompiler.Text", ""}), ({"set", ""}),
@@ -309,24 +311,37 @@ Public Class QAVSConfigTests
     End Sub
 
     <Theory>
-    <InlineData("", "Usage: ConfigurationQA <product>", False)>
-    <InlineData("QAZ 2008 --path {addin}", "Incorrect product name", False)>
-    <InlineData("QAC 2008 --cfg ""Debug|Win32""", "--path option missing!", True)>
-    <InlineData("QAC 2008 --path {addin}", "Cannot find the installtion path for QAC", False)>
-    Public Sub ArgumentErrors_ShowTheirMessage(ByVal args As String, ByVal message As String, ByVal opens As Boolean)
+    <InlineData("", "Usage: ConfigurationQA <product>")>
+    <InlineData("QAZ 2008 --path {addin}", "Incorrect product name")>
+    <InlineData("QAC 2008 --cfg ""Debug|Win32""", "--path option missing!")>
+    <InlineData("QAC 2008 --path {addin}", "Cannot find the installtion path for QAC")>
+    Public Sub ArgumentErrors_ShowTheirMessageAndClose(ByVal args As String, ByVal message As String)
         Dim ini As String = Path.Combine(user, "bin", "QAVSAddin.ini")
+        Dim cfg As String = Path.Combine(user, "QAC", "qavs.cfg")
+        Dim before As String = File.ReadAllText(cfg)
         Dim settings As New VSCommonLib.MySettings()
         If message.StartsWith("Cannot find") Then settings.Save_Config_Parameter("QACPath", Path.Combine(dir, "gone"), ini)
         Start(args)
 
         Assert.StartsWith(message, Answer())
-        If opens Then
-            ' Loading goes on without a settings file: the form opens.
-            WaitWindow("OK")
-        Else
-            WaitExit()
-        End If
+        WaitExit()
+        Assert.Equal(before, File.ReadAllText(cfg))
         If message.StartsWith("Cannot find") Then Assert.Equal("", Setting(ini, "QACPath"))
+    End Sub
+
+    <Fact>
+    Public Sub EditButton_ShowsTheCompilerPersonalityInTheEditor()
+        Start("QAC 2008 --cfg ""Debug|Win32"" --path {addin}")
+
+        Click(WaitWindow("QA C Configuration"), 339, 82)        ' the compiler personality's edit button
+        Dim shown As String = "[WordPad] " & qa & "/personalities/qaccmp08.p_c"
+        For i As Integer = 1 To 20
+            If Traced().Contains(shown) Then Exit For
+            Threading.Thread.Sleep(500)
+        Next
+        Assert.Contains(shown, Traced())
+        Press("Cancel")
+        WaitExit()
     End Sub
 
 End Class

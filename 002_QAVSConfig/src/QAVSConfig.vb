@@ -90,6 +90,7 @@ Public Class QAVSConfig
             If String.IsNullOrEmpty(dllLoc) Then
                 MessageBox.Show("--path option missing!" + vbCrLf + usage, _
                     My.Resources.vsMessage, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                product = ""
                 Return
             End If
             Dim sChar As String = """"
@@ -348,12 +349,12 @@ Public Class QAVSConfig
             qaCfgFile = ""
             userAppCfgFileObvitor = ""
             ' A sibling file with the same base name and the other extension replaces that default
-            ' when it exists. For example, C:\p\a.qacsettings pairs with C:\p\a.qacppsettings.
+            ' when it exists. For example, C:\p\a.QACsettings pairs with C:\p\a.QACPPsettings.
             If Not String.IsNullOrEmpty(usrCfgFile) Then
                 folderPath = Path.GetDirectoryName(usrCfgFile).Trim("\") + "\"
                 fileName = Path.GetFileNameWithoutExtension(usrCfgFile)
-                qaCfgFile = folderPath + fileName + ".qacsettings"
-                userAppCfgFileObvitor = folderPath + fileName + ".qacppsettings"
+                qaCfgFile = folderPath + fileName + ".QACsettings"
+                userAppCfgFileObvitor = folderPath + fileName + ".QACPPsettings"
 
                 'check if a qacpp/qac settings exists
                 Dim userAppCfgFile As String
