@@ -54,18 +54,22 @@ Public Class LibraryJobsTests
     End Sub
 
     <Fact>
-    Public Sub AnalyseFile_WritesFileListThenLicenceRefuses()
-        Dim output As String = Example("analyse util.c")
+    Public Sub AnalyseFile_WritesFileListThenLicenceRefusesEachProduct()
+        Dim output As String = Example("analyse util.c main.cpp")
         Assert.Contains("[VS pane QAC Output] ----- QAC analysis started. Configuration: Debug Win32 -----", output)
         Assert.Contains(Caption & "Unable to obtain the license for: QAC 8.2!", output)
+        Assert.Contains(Caption & "Unable to obtain the license for: QACPP 3.1!", output)
+        Assert.DoesNotContain("start analysing", File.ReadAllText(Path.Combine(user, "bin", "AddInn.log")))
         Assert.Contains(Path.Combine(data, "app", "util.c"), File.ReadAllText(Path.Combine(user, "Temp", "_QACvs.lst")))
     End Sub
 
     <Fact>
     Public Sub ResultsFile_MessagesReachPaneAndErrorList()
         Dim at As String = LongLine(Path.Combine(data, "app", "util.c"))
-        Dim output As String = Example("results util.c")
+        Dim atCpp As String = LongLine(Path.Combine(data, "app", "main.cpp"))
+        Dim output As String = Example("results util.c main.cpp")
         Assert.Contains("[VS pane QAC Output] " & at & ",81): warning QC0001: Line longer than 80 characters.", output)
+        Assert.Contains("[VS pane QACPP Output] " & atCpp & ",81): warning QP0001: Line longer than 80 characters.", output)
         Assert.Contains("[VS task list] " & at & "): warning QC0001: Line longer than 80 characters.", output)
         Assert.Contains("[VS command] View.ErrorList", output)
     End Sub
@@ -138,6 +142,7 @@ Public Class LibraryJobsTests
         Assert.Contains("SetObvitorEnv: True", output)
         Assert.Contains("QACBIN=" & qa & "\bin\", output, StringComparison.OrdinalIgnoreCase)
         Assert.Contains("GetPathFromVer 8.2: " & qa & "\", output)
+        Assert.Contains("QAVSADDIN=" & Path.Combine(dir, "addin") & vbLf, output.Replace(vbCr, ""), StringComparison.OrdinalIgnoreCase)
     End Sub
 
     <Fact>

@@ -361,7 +361,8 @@ Public Class CommandsQA
 
                         ' The licence is taken before the process starts and released after it
                         ' exits. If Lock fails, qaw is never started and the timer stopped above
-                        ' is not restarted.
+                        ' is not restarted. Every product of an analysis asks for its licence.
+                        isAnalysing = (qaAction = "AnalyseFile")
                         If (Licence.Lock(qaproduct, isAnalysing)) Then
 
                             LogFile.WriteLog("AnalyseFile: Licence is locked, start analysing")
@@ -458,7 +459,6 @@ Public Class CommandsQA
                         ToolBar.mcbStopAnalysis.Enabled = False
                         isAnalysing = False
                     End Try
-                    ToolBar.thrRunning = False
                     ToolBar.mcbAnalyseBuild.Enabled = True
                     ToolBar.mcbResultsBuild.Enabled = True
                     isAnalysing = False

@@ -4,7 +4,8 @@
 # registers both products (QAC 8.2, QACPP 3.1) at that folder under HKLM as
 # VSObvitorEnv.GetListKeys/GetPathFromVer read them, sets the web browser command that
 # VSObvitorEnv.SetObvitorEnv reads (HKCR\HTTP\shell\open\command), and writes the analyser path and
-# version into the add-in's init file <add-in install>/bin/QAVSAddin.ini, as an installer would.
+# version and the add-in's own folder (AddinPath) into the add-in's init file
+# <add-in install>/bin/QAVSAddin.ini, as an installer would.
 # Usage: register.sh <installdir> [<add-in install folder, default out/>]
 # Mono keeps the registry in files: $MONO_REGISTRY_PATH, else /etc/mono/registry; one folder per
 # key, names in lower case (Mono lower-cases the names it opens), values in values.xml.
@@ -46,4 +47,5 @@ setkey QACPath "$install"
 setkey QACVersion "$qacver"
 setkey QACPPPath "$install"
 setkey "QAC++Version" "$qacppver"
+setkey AddinPath "$addin"
 echo "Registered QAC $qacver and QACPP $qacppver at $install (registry $store, add-in $addin)"
