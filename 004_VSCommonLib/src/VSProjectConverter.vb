@@ -163,14 +163,10 @@ Public Class VSProjectConverter
         ideSolName = ideSolNameStr
 
         '' qaPrjNameStr
-        If String.IsNullOrEmpty(qaPrjNameStr) Then
-            ' GetQAProjectName reads vcsolutionName, vcprojList, argvcprojList, destPath, product,
-            ' onlyVSPers and ideSolName, so it must stay below the assignments of those fields. It
-            ' may also create the project folder on disk.
-            qaProjectName = GetQAProjectName("")
-        Else
-            qaProjectName = GetQAProjectName(qaPrjNameStr)
-        End If
+        ' GetQAProjectName derives the name when none is given, and reads vcsolutionName, vcprojList,
+        ' argvcprojList, destPath, product, onlyVSPers and ideSolName, so it must stay below the
+        ' assignments of those fields. It may also create the project folder on disk.
+        qaProjectName = GetQAProjectName(qaPrjNameStr)
     End Sub
 
 #End Region
