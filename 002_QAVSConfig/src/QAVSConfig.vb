@@ -77,7 +77,9 @@ Public Class QAVSConfig
                         usrCfgFile = cmds(cnt + 1).Trim(ControlChars.Quote)
                         cnt += 1
                         dir = Path.GetDirectoryName(usrCfgFile)
-                        Directory.SetCurrentDirectory(dir)
+                        If Not String.IsNullOrEmpty(dir) Then
+                            Directory.SetCurrentDirectory(dir)
+                        End If
                     Case "--cfg"
                         cfgName = cmds(cnt + 1).Trim()
                         cnt += 1
@@ -120,6 +122,7 @@ Public Class QAVSConfig
         ' Init reports its own errors and returns early, so an empty value here means the dialog
         ' must not load settings.
         If (String.IsNullOrEmpty(product) Or String.IsNullOrEmpty(QAConfigLoc) Or String.IsNullOrEmpty(prodPath)) Then
+            VsUtills.isLog = True
             Me.Close()
             Return
         End If
@@ -351,7 +354,7 @@ Public Class QAVSConfig
             ' A sibling file with the same base name and the other extension replaces that default
             ' when it exists. For example, C:\p\a.QACsettings pairs with C:\p\a.QACPPsettings.
             If Not String.IsNullOrEmpty(usrCfgFile) Then
-                folderPath = Path.GetDirectoryName(usrCfgFile).Trim("\") + "\"
+                folderPath = Path.GetDirectoryName(Path.GetFullPath(usrCfgFile)).TrimEnd("\") + "\"
                 fileName = Path.GetFileNameWithoutExtension(usrCfgFile)
                 qaCfgFile = folderPath + fileName + ".QACsettings"
                 userAppCfgFileObvitor = folderPath + fileName + ".QACPPsettings"
@@ -440,8 +443,9 @@ Public Class QAVSConfig
     Public Sub Populate(ByVal fileName As String)
 
 
+        Dim file_config As StreamReader = Nothing
         Try
-            Dim file_config As New StreamReader(fileName)
+            file_config = New StreamReader(fileName)
             Me.LBMacroDef.Items.Clear()
             Me.LBInclPath.Items.Clear()
             ' The designer sets both lists to Sorted. That is switched off so that items appear in
@@ -487,13 +491,16 @@ Public Class QAVSConfig
                 End If
                 line = file_config.ReadLine
             End While
-            file_config.Close()
         Catch ex As FileNotFoundException
             MessageBox.Show("File Not Found!", My.Resources.vsMessage, MessageBoxButtons.OK, MessageBoxIcon.Error)
             LogFile.WriteLog("QAConfig->Populate: " + ex.ToString())
         Catch ex As Exception
             MessageBox.Show("Error reading compiler personality!", My.Resources.vsMessage, MessageBoxButtons.OK, MessageBoxIcon.Error)
             LogFile.WriteLog("QAConfig->Populate: " + ex.ToString())
+        Finally
+            If file_config IsNot Nothing Then
+                file_config.Close()
+            End If
         End Try
 
     End Sub
