@@ -265,4 +265,23 @@ Public Class ConverterTests
         Assert.Empty(Directory.GetFiles(Path.Combine(dir, "qaout", "tool_QAC"), "*.p_a", SearchOption.AllDirectories))
     End Sub
 
+    ' ---- the analyser personality from a project's compiler options (VCProjectProperties)
+
+    <Fact>
+    Public Sub Personality_KeepsIncludesAndDefinesOfTheCompilerOptions()
+        Dim dir As String = Prepare("2008")
+        Dim app As String = Path.Combine(dir, "sln", "app")
+        ' An -i whose macro is empty, a missing -@ file, root-relative and share directories, C++ exceptions on.
+        File.WriteAllText(Path.Combine(app, "opts.vcproj"), File.ReadAllText(Path.Combine(app, "app.vcproj")).Replace(
+            "AdditionalIncludeDirectories=""..\lib\inc;.\include""",
+            "AdditionalIncludeDirectories=""..\lib\inc;.\include;\\server\share\inc"" AdditionalOptions=""-i $(NoInc) -i extra -i \inc -@ missing.rsp /EHsc"""))
+        Dim r As RunResult = Convert("2008", dir, "QAC --file opts.p_a --cfg ""Debug|Win32"" --vc sln/app/opts.vcproj")
+        Assert.Equal(0, r.Code)
+        Dim pers As String = ReadFile(dir, "opts.p_a")
+        Assert.Contains("-i """ & Path.Combine(app, "extra") & """", pers, StringComparison.OrdinalIgnoreCase)
+        Assert.Contains("-i """ & Path.GetFullPath("\inc") & """", pers, StringComparison.OrdinalIgnoreCase)
+        Assert.Contains("-i """ & Path.GetFullPath("\\server\share\inc") & """", pers, StringComparison.OrdinalIgnoreCase)
+        Assert.Contains("-d ""_CPPUNWIND""", pers)
+    End Sub
+
 End Class

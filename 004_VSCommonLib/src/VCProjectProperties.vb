@@ -307,8 +307,8 @@ Public Class VCProjectProperties
         ' Collects the values of qaOption from the options string, plus that option from every
         ' file named by "-@". Each file is read line by line through a recursive call, and
         ' relative file names resolve against the process current directory. The final ReadLine
-        ' gives Nothing, which yields an empty list. A missing file makes the whole result
-        ' Nothing; other errors return what was collected so far.
+        ' gives Nothing, which yields an empty list. A missing file, like other errors, returns
+        ' what was collected so far.
         Dim valArr As New ArrayList
         Dim lineOpt As String
         Dim optTokenizer As Tokenizer
@@ -339,7 +339,6 @@ Public Class VCProjectProperties
             End If
 
         Catch ex As FileNotFoundException
-            valArr = Nothing
             LogFile.WriteLog("No options will be added from this file: " + options)
             LogFile.WriteLog(ex.ToString())
 
@@ -352,8 +351,9 @@ Public Class VCProjectProperties
     End Function
     ''' <summary>
     ''' Builds the include list from the compiler's FullIncludePath. Each entry is macro-expanded,
-    ''' stripped of surrounding ', \ and " characters, made absolute and lower-cased, so it compares
-    ''' equal to entries from GetIncludeDir: "C:\Inc\" becomes "c:\inc". Directories that VsUtills
+    ''' stripped of surrounding ' and " characters and of trailing backslashes, made absolute and
+    ''' lower-cased, so it compares equal to entries from GetIncludeDir: "C:\Inc\" becomes "c:\inc",
+    ''' while "\\server\share\inc" keeps its leading backslashes. Directories that VsUtills
     ''' reports as excluded are dropped.
     ''' </summary>
     Private Function GetIncludeFullList(ByVal vcproj As VCProjectEngine.VCProject) As ArrayList
@@ -382,7 +382,7 @@ Public Class VCProjectProperties
                 'replace the marco first
                 arrIncludeD(i) = cfg.Evaluate(arrIncludeD(i).Trim())
                 'also for merged file compiled as c or c++
-                arrIncludeD(i) = arrIncludeD(i).Trim(trimSymbols.ToCharArray())
+                arrIncludeD(i) = arrIncludeD(i).TrimStart(ChrW(39), ChrW(34)).TrimEnd(trimSymbols.ToCharArray())
 
                 If Not String.IsNullOrEmpty(arrIncludeD(i)) Then
                     Dim oneIncludeD As String = Path.GetFullPath(arrIncludeD(i)).ToLower(CultureInfo.InvariantCulture)
@@ -448,8 +448,10 @@ Public Class VCProjectProperties
                 For i As Integer = 0 To incListOpt.Count - 1
                     incListOpt(i) = cfg.Evaluate(incListOpt(i).ToString().Trim())
                     'also for merged file compiled as c or c++
-                    incListOpt(i) = CType(incListOpt(i), String).Trim(trimSymbols.ToCharArray())
-                    incListOpt(i) = Path.GetFullPath(incListOpt(i).ToString()).ToLower(CultureInfo.InvariantCulture)
+                    incListOpt(i) = CType(incListOpt(i), String).TrimStart(ChrW(39), ChrW(34)).TrimEnd(trimSymbols.ToCharArray())
+                    If Not String.IsNullOrEmpty(incListOpt(i)) Then
+                        incListOpt(i) = Path.GetFullPath(incListOpt(i).ToString()).ToLower(CultureInfo.InvariantCulture)
+                    End If
                     ' add the evaluated directories to list if are not present in the Includes directories array
                     If Not incDir.Contains(incListOpt(i)) Then
                         If Not String.IsNullOrEmpty(incListOpt(i)) Then
@@ -829,7 +831,7 @@ Public Class VCProjectProperties
         Dim macroarrMidl() As String = Nothing
         Dim midlTool As VCProjectEngine.VCMidlTool = Nothing
         Dim listDefines As New ArrayList
-        ' Holds the MIDL tool's AdditionalOptions; the /GX, /EH and /GZ checks below search this
+        ' Holds the compiler tool's AdditionalOptions; the /GX, /EH and /GZ checks below search this
         ' string.
         Dim librt As String = ""
         Try
@@ -848,8 +850,8 @@ Public Class VCProjectProperties
                     LogFile.WriteLog("GetPredefinedMacros with prop sheet: " + propSheet.Name)
                 End If
 
-                If midlTool IsNot Nothing Then
-                    librt = midlTool.AdditionalOptions
+                If compilerTool.AdditionalOptions IsNot Nothing Then
+                    librt = compilerTool.AdditionalOptions
                 End If
             Catch ex As ArgumentNullException
                 librt = ""
@@ -1290,7 +1292,7 @@ Public Class VCProjectProperties
                     If Not String.IsNullOrEmpty(outputPers(indexArray)) Then
                         ' Both lists hold lower-cased full paths, so this skips directories
                         ' already written from addIncludes.
-                        If (addIncludes.IndexOf(outputPers(indexArray)) < 0) Then
+                        If (addIncludes Is Nothing OrElse addIncludes.IndexOf(outputPers(indexArray)) < 0) Then
                             sw.WriteLine("-i " & CType(Chr(34), String) & outputPers(indexArray) & CType(Chr(34), String))
                             LogFile.WriteLog("Includes files: " & outputPers(indexArray))
                         End If
