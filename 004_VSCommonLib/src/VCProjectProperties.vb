@@ -1217,11 +1217,11 @@ Public Class VCProjectProperties
 
         Dim outputVCProject As String
         Dim indexArray As Integer
+        Dim sw As StreamWriter = Nothing
 
         Try
 
             ' creating personality file for VS analyser
-            Dim sw As StreamWriter
             ' Overwrites any existing file and writes in the system's default ANSI code page.
             sw = New StreamWriter(fileName, False, System.Text.Encoding.Default)
 
@@ -1347,6 +1347,9 @@ Public Class VCProjectProperties
         Catch ex As Exception
             vsPersFile = Nothing
             LogFile.WriteLog(ex.ToString())
+            If sw IsNot Nothing Then
+                sw.Close()
+            End If
         End Try
         LogFile.WriteLog("CreateVSAnalyserPers: " + vsPersFile)
         Return vsPersFile
@@ -1377,17 +1380,17 @@ Public Class VCProjectProperties
         ' so far stay in list.
         Try
 
-            Dim reader As StreamReader = New StreamReader(addOptFile)
-            Dim line As String
+            Using reader As StreamReader = New StreamReader(addOptFile)
+                Dim line As String
 
-            line = reader.ReadLine()
-            While line IsNot Nothing
-                Dim resline As String = extLine(line)
-                setPPFlags(line)
-                list.Add(resline)
                 line = reader.ReadLine()
-            End While
-            reader.Close()
+                While line IsNot Nothing
+                    Dim resline As String = extLine(line)
+                    setPPFlags(line)
+                    list.Add(resline)
+                    line = reader.ReadLine()
+                End While
+            End Using
             If Not String.IsNullOrEmpty(resFile) Then
 
                 Dim writer As StreamWriter = New StreamWriter(resFile)
@@ -1408,7 +1411,8 @@ Public Class VCProjectProperties
 
     End Sub
     ''' <summary>
-    ''' Returns the line unchanged unless it starts with one of the optList prefixes. In that case
+    ''' Returns the line unchanged unless it starts with one of the optList prefixes and its path
+    ''' can be made absolute (an empty path cannot). In that case
     ''' the path is trimmed of spaces and quotes, made absolute against the current directory and
     ''' quoted again: -i "..\inc" with current directory C:\prj gives -i "C:\inc". Leading
     ''' whitespace is not trimmed here, so an indented option is copied as it is.
@@ -1427,7 +1431,11 @@ Public Class VCProjectProperties
             
                 ' Spaces and quotes are removed from both ends: " "..\inc" " becomes ..\inc.
                 optPath = optPath.Trim(" "c, """"c)
-                optPath = Path.GetFullPath(optPath)
+                Try
+                    optPath = Path.GetFullPath(optPath)
+                Catch ex As Exception
+                    Return extLine
+                End Try
                 extLine = optList(i) + """" + optPath + """"
                 Return extLine
 
