@@ -17,7 +17,8 @@ Public Class GenerateProject
     Public Shared isAnalysing As Boolean = False
 
     ''' <summary>
-    ''' Set only when the QA project is missing. StartAction runs its action only while this is Yes.
+    ''' Yes at the start of each StartAction; set to the user's answer when the QA project is missing.
+    ''' StartAction runs its action only while this is Yes.
     ''' </summary>
     Private Shared dlgRes As System.Windows.Forms.DialogResult = System.Windows.Forms.DialogResult.Yes
     Private Shared action As String
@@ -473,6 +474,9 @@ Public Class GenerateProject
 
                     Dim stdOutput As StreamReader = prjdspProcess.StandardOutput
                     Dim stdError As StreamReader = prjdspProcess.StandardError
+                    ' Standard error is read alongside standard output, so neither pipe can fill up
+                    ' and stop qaw.
+                    Dim stdErrorRead As Tasks.Task(Of String) = stdError.ReadToEndAsync()
                     Dim res As Integer = 0
                     ' tskNo is reset before reading and checked after the loop. The Error List is
                     ' opened only for the HTML modes, and only when tskNo is above zero.
@@ -499,8 +503,7 @@ Public Class GenerateProject
                         outputStr = stdOutput.ReadLine()
                     End While
                     VSOutputMessages.FlushErrorListItems(prodVar)
-                    ' Standard error is read only after standard output has ended.
-                    Dim errorProc As String = stdError.ReadToEnd()
+                    Dim errorProc As String = stdErrorRead.Result
                     If Not String.IsNullOrEmpty(errorProc) Then
                         VSOutputMessages.WriteToQAPane(prodVar & " Output", vbCrLf & errorProc, False)
                     End If
@@ -634,7 +637,7 @@ Public Class GenerateProject
     ''' <summary>
     ''' Builds the converter command line from the active project and selection and sets vccfgName.
     ''' With onlyVSPers it writes an analyser personality to vsPers; otherwise it creates prjConv.
-    ''' Returns Nothing after an exception.
+    ''' Returns Nothing after an exception or when the personality cannot be written.
     ''' </summary>
     Public Shared Function GetPrjConvArgs(ByVal product As String, Optional ByVal onlyVSPers As Boolean = False, _
                                           Optional ByVal vsPers As String = Nothing) As String
@@ -794,11 +797,13 @@ Public Class GenerateProject
                     product)
                 Dim res As String = vcPersCreate.CreateVSAnalyserPers(vcProj, _
                                                                        False, vsPers, pchOption.pchNone)
-                ' An empty result means the personality was written. On failure the argument
-                ' string set above is returned unchanged.
-                If String.IsNullOrEmpty(res) Then
+                ' Nothing means the personality could not be written; then Nothing is returned, as
+                ' after an exception.
+                If Not res Is Nothing Then
                     LogFile.WriteLog("Analyser Personality OK: " & vsPers)
                 Else
+                    LogFile.WriteLog("Analyser Personality errors: " & vsPers)
+                    prjconvArgs = Nothing
                     GoTo cleanup
 
                 End If
@@ -882,6 +887,8 @@ cleanup:
                 LogFile.WriteLog("Create project: " & cprocess.StartInfo.FileName & _
                                                          " " & cprocess.StartInfo.Arguments)
                 cprocess.Start()
+                ' The redirected output is read to its end, so a full pipe cannot stop the converter.
+                cprocess.StandardOutput.ReadToEnd()
                 cprocess.WaitForExit()
                 If cprocess.HasExited Then
                     LogFile.WriteLog("Project Converter exit code: " & cprocess.ExitCode)
@@ -1109,11 +1116,11 @@ cleanup:
         Dim selectedMode As String = VsUtills.GetModeView(prodVar, VsUtills.GetVCProjSelItem(Nothing))
         Dim projQA As String = GetQAProjectName(prodVar)
 
+        dlgRes = DialogResult.Yes
         If StartQAGeneration() = 0 Then
-            ' dlgRes is assigned only when the QA project file is missing, so otherwise it still
-            ' holds the answer from an earlier call, starting as Yes. When the user declines for
-            ' StartQA, the GUI has already been started inside StartQAGeneration and is not
-            ' started again here.
+            ' dlgRes is assigned only when the QA project file is missing, so otherwise it stays
+            ' Yes. When the user declines for StartQA, the GUI has already been started inside
+            ' StartQAGeneration and is not started again here.
             If dlgRes = DialogResult.Yes Then
                 Select Case action
                     Case "ResultsBuild"
@@ -1132,9 +1139,10 @@ cleanup:
     End Sub
 
     ''' <summary>
-    ''' Creates the QA project through prjConv. Returns 3 when no solution file is found for the
-    ''' selected solution folders, 7 when the pre-build fails, and otherwise the converter result
-    ''' plus 10. Messages are shown only for GenerateProject.
+    ''' Creates the QA project through prjConv. Returns 1 when the converter arguments cannot be
+    ''' obtained, 3 when no solution file is found for the selected solution folders, 7 when the
+    ''' pre-build fails, and otherwise the converter result plus 10. Apart from the first, messages
+    ''' are shown only for GenerateProject.
     ''' </summary>
     Public Shared Function RunProjectConverter(ByVal product As String) As Integer
         Dim retCode As Integer = 0
@@ -1145,8 +1153,13 @@ cleanup:
         ' prjConv, all of which are used below.
         Dim argtmp As String = GetPrjConvArgs(product)
 
-        ' prjConv is assigned inside GetPrjConvArgs only when onlyVSPers is False and no exception
-        ' occurs. If that call failed, prjConv still holds an earlier converter or Nothing.
+        ' prjConv is assigned inside GetPrjConvArgs only when it returns arguments. If that call
+        ' failed, prjConv still holds an earlier converter or Nothing, so nothing is converted.
+        If String.IsNullOrEmpty(argtmp) Then
+            MessageBox.Show("Cannot obtain arguments to create analyser personality and/or QA project!", VsUtills.VsMessage, _
+                                            MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error)
+            Return 1
+        End If
         prjConv.EliminateSubProjects()
 
         ' Configure any solution(s) associated with the project(s) if it wasn't configured in the solution manager.
