@@ -172,6 +172,10 @@ Public Class CommandsQA
             ToolBar.ButtonsEnable()
             Return copyFileList
 
+        Finally
+            ' Closing again after the normal close above does nothing.
+            If Not qcWriter Is Nothing Then qcWriter.Close()
+            If Not qppWriter Is Nothing Then qppWriter.Close()
         End Try
 
         Return copyFileList
@@ -372,6 +376,9 @@ Public Class CommandsQA
                             Dim sOutput1, sOutput2 As IO.StreamReader
                             sOutput1 = myProcess.StandardOutput
                             sOutput2 = myProcess.StandardError
+                            ' Standard error is read alongside standard output, so neither pipe
+                            ' can fill up and stop qaw.
+                            Dim stdErrorRead As Tasks.Task(Of String) = sOutput2.ReadToEndAsync()
                             Dim stdErrorText, line1 As String
                             Dim tskNoPerFile As Integer
                             tskNoPerFile = 0
@@ -398,9 +405,7 @@ Public Class CommandsQA
                                 line1 = sOutput1.ReadLine()
                             End While
 
-                            ' Standard error is read in one piece only after standard output has
-                            ' ended.
-                            stdErrorText = sOutput2.ReadToEnd()
+                            stdErrorText = stdErrorRead.Result
                             If Not String.IsNullOrEmpty(stdErrorText) Then
                                 VSOutputMessages.WriteToQAPane(qaproduct & " Output", vbCrLf & stdErrorText, False)
                             End If
