@@ -7,9 +7,9 @@ Public Class MessageFilter
     ''' Values match the COM SERVERCALL constants; only the numbers matter, not their order.
     ''' </summary>
     Private Enum SERVERCALL As Integer
-        SERVERCALL_HANDLED = 1
+        SERVERCALL_HANDLED = 0
         SERVERCALL_RETRYLATER = 2
-        SERVERCALL_REJECTED = 0
+        SERVERCALL_REJECTED = 1
     End Enum
 
     Private Enum PENDINGMSG As Integer
