@@ -182,6 +182,27 @@ Public Class ConverterTests
         Assert.Contains("--cfg option should be specified for --file option", r.Errors)
     End Sub
 
+    <Theory>
+    <InlineData("2005")>
+    <InlineData("2008")>
+    <InlineData("2010")>
+    Public Sub FileOption_PersonalityNotWritten_Exit4(ByVal year As String)
+        Dim dir As String = Prepare(year)
+        Dim r As RunResult = Convert(year, dir, "QAC --vc sln/app/app.vcproj --cfg ""Debug|Win32"" --file nodir/app.p_a")
+        Assert.Equal(4, r.Code)
+        Assert.DoesNotContain("Analyser personality was created", r.Errors)
+    End Sub
+
+    <Theory>
+    <InlineData("2005")>
+    <InlineData("2008")>
+    Public Sub QacPlusPlus_TakenAsQACPP(ByVal year As String)
+        Dim dir As String = Prepare(year)
+        Dim r As RunResult = Convert(year, dir, "qac++ --vc sln/app/app.vcproj")
+        Assert.Equal(0, r.Code)
+        Assert.True(File.Exists(Path.Combine(dir, "qaout", "app_QACPP", "app_QACPP.prj")))
+    End Sub
+
     <Fact>
     Public Sub BuildPrj_BuildsInTheSolution_OrExit7()
         Dim dir As String = Prepare("2008")

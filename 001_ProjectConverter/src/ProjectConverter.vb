@@ -677,7 +677,7 @@ Partial Class ProjectConverter
 
     ''' <summary>
     ''' Returns 0 on success, 1 for unusable arguments, 3 for I/O errors and 2 for any other
-    ''' exception. Only the first --vc project is used.
+    ''' exception or a personality that was not written. Only the first --vc project is used.
     ''' </summary>
     Public Shared Function GeneratePersonality() As Integer
 
@@ -713,12 +713,13 @@ Partial Class ProjectConverter
 
                 Dim createP As String = VSProperties.CreateVSAnalyserPers(vcProj1, False, VSPers, pchOption.pchNone)
 
-                If String.IsNullOrEmpty(createP) Then
+                If Not String.IsNullOrEmpty(createP) Then
 
                     WriteLog("Analyser Personality OK: " & VSPers)
 
                 Else
 
+                    GeneratePersonality = 2
                     Exit Function
                 End If
             Else

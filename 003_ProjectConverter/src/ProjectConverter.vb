@@ -271,8 +271,8 @@ Partial Friend Class ProjectConverter
 
     ''' <summary>
     ''' Returns 0 on success, 1 when there is no --vc project or the project or configuration
-    ''' cannot be found, 3 on an I/O error and 2 on any other exception. Only the first --vc
-    ''' project is used.
+    ''' cannot be found, 3 on an I/O error and 2 on any other exception or a personality that was
+    ''' not written. Only the first --vc project is used.
     ''' </summary>
     Public Shared Function GeneratePersonality() As Integer
 
@@ -304,8 +304,10 @@ Partial Friend Class ProjectConverter
                 vcproject.Name, sysIncludeDir, tab, pretok, usrAnlPers, indent, anlAddOptFileName, destPath, qaPrjName, product)
 
                 Dim res As String = vsProjSettings.CreateVSAnalyserPers(vcproject, False, VSPers, pchOption.pchNone)
-                If String.IsNullOrEmpty(res) Then
+                If Not String.IsNullOrEmpty(res) Then
                     WriteLog("Analyser Personality OK: " & VSPers)
+                Else
+                    Return 2
                 End If
             Else
                 WriteToConsole("Option --file: Cannot find the specified project!")

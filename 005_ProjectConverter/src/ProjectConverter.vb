@@ -535,7 +535,8 @@ Partial Class ProjectConverter
 
     ''' <summary>
     ''' Only the first --vc project and the last --cfg name are used. The return values are 1 for
-    ''' bad input, 2 for an unexpected error and 3 for an I/O error.
+    ''' bad input, 2 for an unexpected error or a personality that was not written and 3 for an I/O
+    ''' error.
     ''' </summary>
     Public Shared Function GeneratePersonality() As Integer
         Try
@@ -562,8 +563,10 @@ Partial Class ProjectConverter
                     Dim anl_error As String
                     Dim pers As New VCProjectProperties(vcproject.Platforms, conf, vcproject.ProjectDirectory, vcproject.Name, sysIncludeDir, tab, pretok, usrAnlPers, indent, anlAddOptFileName, destPath, qaPrjName, product)
                     anl_error = pers.CreateVSAnalyserPers(vcproject, False, VSPers, Microsoft.VisualStudio.VCProjectEngine.pchOption.pchNone)
-                    If String.IsNullOrEmpty(anl_error) Then
+                    If Not String.IsNullOrEmpty(anl_error) Then
                         WriteLog("Analyser Personality OK: " + VSPers)
+                    Else
+                        Return 2
                     End If
                 End If
             Else
