@@ -430,6 +430,8 @@ Partial Class ProjectConverter
         Catch exCom As COMException
 
             WriteToConsole(exCom.ToString())
+            rCode = 5
+            CloseDTE()
 
         Catch ex As Exception
 

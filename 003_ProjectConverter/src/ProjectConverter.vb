@@ -665,6 +665,8 @@ Partial Friend Class ProjectConverter
 
         Catch ex As COMException
             WriteToConsole(ex.ToString())
+            returnValue = 5
+            CloseDTE()
 
         Catch ex As Exception
             WriteToConsole(ex.ToString())

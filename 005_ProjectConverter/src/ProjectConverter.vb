@@ -321,6 +321,8 @@ Partial Class ProjectConverter
 
         Catch ex As System.Runtime.InteropServices.COMException
             WriteToConsole(ex.ToString)
+            returnCode = 5
+            CloseDTE()
         Catch ex As Exception
             WriteToConsole(ex.ToString)
             WriteLog(ex.ToString)
