@@ -10,7 +10,7 @@ Partial Class ProjectConverter
         Dim slnFile As String = ideSolName
         If String.IsNullOrEmpty(slnFile) Then
             For Each name As String In vcsolutionName
-                If IO.File.Exists(name) And IO.Path.GetExtension(name).Equals(".sln") Then
+                If IO.File.Exists(name) And IO.Path.GetExtension(name).Equals(".sln", StringComparison.OrdinalIgnoreCase) Then
                     slnFile = name
                     Exit For
                 End If

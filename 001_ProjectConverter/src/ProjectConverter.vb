@@ -193,7 +193,7 @@ Partial Class ProjectConverter
                     slnNotExists.Add(vcsolutionName.Item(rmIndex))
                 Else
 
-                    If (Path.GetExtension(CStr(vcsolutionName.Item(rmIndex))).Equals(".sln")) Then
+                    If (Path.GetExtension(CStr(vcsolutionName.Item(rmIndex))).Equals(".sln", StringComparison.OrdinalIgnoreCase)) Then
                         isSol = True
                     End If
                 End If

@@ -473,7 +473,7 @@ Partial Friend Class ProjectConverter
                 End If
                 If Not IO.File.Exists(vcsolutionName(index)) Then
                     notVcsln.Add(vcsolutionName(index))
-                ElseIf IO.Path.GetExtension(CType(vcsolutionName(index), String)).Equals(".sln") Then
+                ElseIf IO.Path.GetExtension(CType(vcsolutionName(index), String)).Equals(".sln", StringComparison.OrdinalIgnoreCase) Then
                     isSol = True
                 End If
             Next

@@ -642,7 +642,7 @@ Public Class VSProjectConverter
                         outprjName = System.IO.Path.GetFileNameWithoutExtension(ideSolName) & "_Projects_" & product
                     Else
                         Dim sub_sol As String = ""
-                        If vcsolutionName(0).ToString.EndsWith(".sln") Then
+                        If vcsolutionName(0).ToString.EndsWith(".sln", StringComparison.OrdinalIgnoreCase) Then
                             '' -sln option is given but no project is in the solution configuration 	
                             outprjName = System.IO.Path.GetFileNameWithoutExtension(vcsolutionName(0).ToString()) & "_Projects_" & product
                         Else
@@ -1694,7 +1694,7 @@ Public Class VSProjectConverter
         '' look for hidden entries
         For Each solName As String In vcsolutionName
             If Not String.IsNullOrEmpty(solName) Then
-                If Not solName.EndsWith(".sln") Then
+                If Not solName.EndsWith(".sln", StringComparison.OrdinalIgnoreCase) Then
                     subsolProjects.Add(solName)
                 Else
                     '' the whole solution is chuse to be converted.
@@ -1755,7 +1755,7 @@ Public Class VSProjectConverter
             failList.Clear()
             '' add to the build list all vc projects if no project or solution folder were associated
             If argvcprojList.Count = 0 Then
-                If vcsolutionName.Count = 0 OrElse (vcsolutionName.Count = 1 And vcsolutionName(0).ToString.EndsWith(".sln")) Then
+                If vcsolutionName.Count = 0 OrElse (vcsolutionName.Count = 1 And vcsolutionName(0).ToString.EndsWith(".sln", StringComparison.OrdinalIgnoreCase)) Then
                     '' add all projects into the build list
                     For i As Integer = 0 To vcprojList.Count - 1
                         prjsToBuild.Add(vcprojList(i))

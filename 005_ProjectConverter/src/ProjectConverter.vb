@@ -125,10 +125,10 @@ Partial Class ProjectConverter
                 If (Not File.Exists(vcsolutionName.Item(i))) Then
                     projList.Add(vcsolutionName.Item(i))
                 Else
-                    ' Only an existing file whose extension is exactly ".sln" marks the run as a
+                    ' Only an existing file whose extension is ".sln" in any case marks the run as a
                     ' solution run. Entries that are not existing files are collected in projList
                     ' as folders.
-                    If Path.GetExtension(vcsolutionName.Item(i)).Equals(".sln") Then
+                    If Path.GetExtension(vcsolutionName.Item(i)).Equals(".sln", StringComparison.OrdinalIgnoreCase) Then
                         isSol = True
                     End If
                 End If
