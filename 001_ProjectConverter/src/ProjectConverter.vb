@@ -101,7 +101,8 @@ Partial Class ProjectConverter
 
         Try
 
-            ' Built before SetProfile runs, so appName here still holds its initial value.
+            SetProfile(System.IO.Path.GetFileNameWithoutExtension(Environment.GetCommandLineArgs()(0)))
+
             usage = "Usage: " & appName & " <product>" & vbCrLf _
                 & vbTab & "--sln OR --vc" & vbCrLf _
                 & vbTab & "--sln <SolutionName>" & vbCrLf _
@@ -156,8 +157,6 @@ Partial Class ProjectConverter
                 Main = 6
                 Exit Function
             End If
-
-            SetProfile(System.IO.Path.GetFileNameWithoutExtension(args(0)))
 
             Dim errormsg As String = InitiateVariables(args)
 

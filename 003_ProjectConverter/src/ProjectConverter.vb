@@ -386,6 +386,10 @@ Partial Friend Class ProjectConverter
         Dim returnValue As Integer = 0
 
         Try
+            ' This runs before the usage text, which names appName, and before InitiateVariables
+            ' because --ver prints vsVer.
+            SetProfile(IO.Path.GetFileNameWithoutExtension(Environment.GetCommandLineArgs()(0)))
+
             usage = "Usage: " & appName & " <product>" & vbCrLf &
            vbTab & "--sln OR --vc" & vbCrLf &
            vbTab & "--sln <SolutionName>" & vbCrLf &
@@ -442,9 +446,6 @@ Partial Friend Class ProjectConverter
                 product = ""
                 Return 6
             End If
-
-            ' This runs before InitiateVariables because --ver prints vsVer.
-            SetProfile(IO.Path.GetFileNameWithoutExtension(args(0)))
 
             'Check the parameters 
             Dim params As String = InitiateVariables(args)

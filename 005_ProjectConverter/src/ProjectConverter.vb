@@ -54,6 +54,7 @@ Partial Class ProjectConverter
     <STAThread()> _
     Shared Function Main() As Integer
         Dim returnCode As Integer = 0
+        SetProfile(Path.GetFileNameWithoutExtension(Environment.GetCommandLineArgs()(0)))
         usage = "Usage: " + appName + " <product>" _
             + vbCrLf + vbTab + "--sln OR --vc" _
             + vbCrLf + vbTab + "--sln <SolutionName>" _
@@ -101,8 +102,6 @@ Partial Class ProjectConverter
                 product = ""
                 Return 6
             End If
-
-            SetProfile(Path.GetFileNameWithoutExtension(argv(0)))
 
             Dim errmsg As String = InitiateVariables(argv)
 
