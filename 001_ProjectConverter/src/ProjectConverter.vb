@@ -101,7 +101,8 @@ Partial Class ProjectConverter
 
         Try
 
-            ' Built before SetProfile runs, so appName here still holds its initial value.
+            SetProfile(System.IO.Path.GetFileNameWithoutExtension(Environment.GetCommandLineArgs()(0)))
+
             usage = "Usage: " & appName & " <product>" & vbCrLf _
                 & vbTab & "--sln OR --vc" & vbCrLf _
                 & vbTab & "--sln <SolutionName>" & vbCrLf _
@@ -157,8 +158,6 @@ Partial Class ProjectConverter
                 Exit Function
             End If
 
-            SetProfile(System.IO.Path.GetFileNameWithoutExtension(args(0)))
-
             Dim errormsg As String = InitiateVariables(args)
 
             ' With --ver the version text was already printed, so missing product or project
@@ -193,7 +192,7 @@ Partial Class ProjectConverter
                     slnNotExists.Add(vcsolutionName.Item(rmIndex))
                 Else
 
-                    If (Path.GetExtension(CStr(vcsolutionName.Item(rmIndex))).Equals(".sln")) Then
+                    If (Path.GetExtension(CStr(vcsolutionName.Item(rmIndex))).Equals(".sln", StringComparison.OrdinalIgnoreCase)) Then
                         isSol = True
                     End If
                 End If
@@ -430,6 +429,8 @@ Partial Class ProjectConverter
         Catch exCom As COMException
 
             WriteToConsole(exCom.ToString())
+            rCode = 5
+            CloseDTE()
 
         Catch ex As Exception
 
@@ -677,7 +678,7 @@ Partial Class ProjectConverter
 
     ''' <summary>
     ''' Returns 0 on success, 1 for unusable arguments, 3 for I/O errors and 2 for any other
-    ''' exception. Only the first --vc project is used.
+    ''' exception or a personality that was not written. Only the first --vc project is used.
     ''' </summary>
     Public Shared Function GeneratePersonality() As Integer
 
@@ -713,12 +714,13 @@ Partial Class ProjectConverter
 
                 Dim createP As String = VSProperties.CreateVSAnalyserPers(vcProj1, False, VSPers, pchOption.pchNone)
 
-                If String.IsNullOrEmpty(createP) Then
+                If Not String.IsNullOrEmpty(createP) Then
 
                     WriteLog("Analyser Personality OK: " & VSPers)
 
                 Else
 
+                    GeneratePersonality = 2
                     Exit Function
                 End If
             Else

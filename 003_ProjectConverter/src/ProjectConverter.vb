@@ -271,8 +271,8 @@ Partial Friend Class ProjectConverter
 
     ''' <summary>
     ''' Returns 0 on success, 1 when there is no --vc project or the project or configuration
-    ''' cannot be found, 3 on an I/O error and 2 on any other exception. Only the first --vc
-    ''' project is used.
+    ''' cannot be found, 3 on an I/O error and 2 on any other exception or a personality that was
+    ''' not written. Only the first --vc project is used.
     ''' </summary>
     Public Shared Function GeneratePersonality() As Integer
 
@@ -304,8 +304,10 @@ Partial Friend Class ProjectConverter
                 vcproject.Name, sysIncludeDir, tab, pretok, usrAnlPers, indent, anlAddOptFileName, destPath, qaPrjName, product)
 
                 Dim res As String = vsProjSettings.CreateVSAnalyserPers(vcproject, False, VSPers, pchOption.pchNone)
-                If String.IsNullOrEmpty(res) Then
+                If Not String.IsNullOrEmpty(res) Then
                     WriteLog("Analyser Personality OK: " & VSPers)
+                Else
+                    Return 2
                 End If
             Else
                 WriteToConsole("Option --file: Cannot find the specified project!")
@@ -384,6 +386,10 @@ Partial Friend Class ProjectConverter
         Dim returnValue As Integer = 0
 
         Try
+            ' This runs before the usage text, which names appName, and before InitiateVariables
+            ' because --ver prints vsVer.
+            SetProfile(IO.Path.GetFileNameWithoutExtension(Environment.GetCommandLineArgs()(0)))
+
             usage = "Usage: " & appName & " <product>" & vbCrLf &
            vbTab & "--sln OR --vc" & vbCrLf &
            vbTab & "--sln <SolutionName>" & vbCrLf &
@@ -441,9 +447,6 @@ Partial Friend Class ProjectConverter
                 Return 6
             End If
 
-            ' This runs before InitiateVariables because --ver prints vsVer.
-            SetProfile(IO.Path.GetFileNameWithoutExtension(args(0)))
-
             'Check the parameters 
             Dim params As String = InitiateVariables(args)
             ' With --ver, the missing-option message is replaced by exit code 0. When all
@@ -471,7 +474,7 @@ Partial Friend Class ProjectConverter
                 End If
                 If Not IO.File.Exists(vcsolutionName(index)) Then
                     notVcsln.Add(vcsolutionName(index))
-                ElseIf IO.Path.GetExtension(CType(vcsolutionName(index), String)).Equals(".sln") Then
+                ElseIf IO.Path.GetExtension(CType(vcsolutionName(index), String)).Equals(".sln", StringComparison.OrdinalIgnoreCase) Then
                     isSol = True
                 End If
             Next
@@ -663,6 +666,8 @@ Partial Friend Class ProjectConverter
 
         Catch ex As COMException
             WriteToConsole(ex.ToString())
+            returnValue = 5
+            CloseDTE()
 
         Catch ex As Exception
             WriteToConsole(ex.ToString())

@@ -54,6 +54,7 @@ Partial Class ProjectConverter
     <STAThread()> _
     Shared Function Main() As Integer
         Dim returnCode As Integer = 0
+        SetProfile(Path.GetFileNameWithoutExtension(Environment.GetCommandLineArgs()(0)))
         usage = "Usage: " + appName + " <product>" _
             + vbCrLf + vbTab + "--sln OR --vc" _
             + vbCrLf + vbTab + "--sln <SolutionName>" _
@@ -102,8 +103,6 @@ Partial Class ProjectConverter
                 Return 6
             End If
 
-            SetProfile(Path.GetFileNameWithoutExtension(argv(0)))
-
             Dim errmsg As String = InitiateVariables(argv)
 
             If errmsg IsNot Nothing Then
@@ -125,10 +124,10 @@ Partial Class ProjectConverter
                 If (Not File.Exists(vcsolutionName.Item(i))) Then
                     projList.Add(vcsolutionName.Item(i))
                 Else
-                    ' Only an existing file whose extension is exactly ".sln" marks the run as a
+                    ' Only an existing file whose extension is ".sln" in any case marks the run as a
                     ' solution run. Entries that are not existing files are collected in projList
                     ' as folders.
-                    If Path.GetExtension(vcsolutionName.Item(i)).Equals(".sln") Then
+                    If Path.GetExtension(vcsolutionName.Item(i)).Equals(".sln", StringComparison.OrdinalIgnoreCase) Then
                         isSol = True
                     End If
                 End If
@@ -321,6 +320,8 @@ Partial Class ProjectConverter
 
         Catch ex As System.Runtime.InteropServices.COMException
             WriteToConsole(ex.ToString)
+            returnCode = 5
+            CloseDTE()
         Catch ex As Exception
             WriteToConsole(ex.ToString)
             WriteLog(ex.ToString)
@@ -535,7 +536,8 @@ Partial Class ProjectConverter
 
     ''' <summary>
     ''' Only the first --vc project and the last --cfg name are used. The return values are 1 for
-    ''' bad input, 2 for an unexpected error and 3 for an I/O error.
+    ''' bad input, 2 for an unexpected error or a personality that was not written and 3 for an I/O
+    ''' error.
     ''' </summary>
     Public Shared Function GeneratePersonality() As Integer
         Try
@@ -562,8 +564,10 @@ Partial Class ProjectConverter
                     Dim anl_error As String
                     Dim pers As New VCProjectProperties(vcproject.Platforms, conf, vcproject.ProjectDirectory, vcproject.Name, sysIncludeDir, tab, pretok, usrAnlPers, indent, anlAddOptFileName, destPath, qaPrjName, product)
                     anl_error = pers.CreateVSAnalyserPers(vcproject, False, VSPers, Microsoft.VisualStudio.VCProjectEngine.pchOption.pchNone)
-                    If String.IsNullOrEmpty(anl_error) Then
+                    If Not String.IsNullOrEmpty(anl_error) Then
                         WriteLog("Analyser Personality OK: " + VSPers)
+                    Else
+                        Return 2
                     End If
                 End If
             Else
