@@ -265,4 +265,41 @@ Public Class ConverterTests
         Assert.Empty(Directory.GetFiles(Path.Combine(dir, "qaout", "tool_QAC"), "*.p_a", SearchOption.AllDirectories))
     End Sub
 
+    ' ---- VSProjectConverter: the project file's markers, its failure codes and the build selection
+
+    <Fact>
+    Public Sub SingleProject_ClosesOnlyTheSubProjectListItOpens()
+        Dim dir As String = Prepare("2008")
+        Assert.Equal(0, Convert("2008", dir, "QAC --vc sln/app/app.vcproj").Code)
+        Dim prj As String = ReadFile(dir, "qaout", "app_QAC", "app_QAC.prj")
+        Assert.Equal(1, prj.Split({"StartSubProjectMarker"}, StringSplitOptions.None).Length - 1)
+        Assert.Equal(1, prj.Split({"EndSubProjectMarker"}, StringSplitOptions.None).Length - 1)
+    End Sub
+
+    <Fact>
+    Public Sub ProjectFileDenied_Exit14_OutputPathTooLong_Exit15()
+        Dim dir As String = Prepare("2008")
+        ' A folder holds the project file's name, so writing it is denied.
+        Directory.CreateDirectory(Path.Combine(dir, "out", "taken.prj"))
+        Assert.Equal(14, Convert("2008", dir, "QAC --vc sln/app/app.vcproj --op out --name taken.prj").Code)
+
+        Dim vcproj As String = Path.Combine(dir, "sln", "lib", "lib.vcproj")
+        File.WriteAllText(vcproj, File.ReadAllText(vcproj).Replace("Name=""lib""", "Name=""" & New String("l"c, 300) & """"))
+        ' The project's output folder takes its name, among listed projects and in a solution folder.
+        Assert.Equal(15, Convert("2008", dir, "QAC --vc sln/app/app.vcproj --vc sln/lib/lib.vcproj").Code)
+        Assert.Equal(15, Convert("2008", dir, "QAC --sln sln/samples.sln").Code)
+    End Sub
+
+    <Fact>
+    Public Sub BuildPrj_BuildsOnlyTheProjectsTheSolutionBuilds()
+        Dim dir As String = Prepare("2008")
+        ' tool is built in no solution configuration.
+        File.WriteAllLines(Path.Combine(dir, "sln", "nobuild.sln"),
+                           File.ReadAllLines(Path.Combine(dir, "sln", "samples.sln")).Where(Function(l) Not l.Contains("4E03}.Debug|Win32.Build.0")))
+        Dim r As RunResult = Convert("2008", dir, "QAC --sln sln/nobuild.sln --buildprj")
+        Assert.Equal(0, r.Code)
+        Assert.Contains("[VS build] Debug|Win32 lib", r.Output)
+        Assert.DoesNotContain("tool.vcxproj", r.Output)
+    End Sub
+
 End Class

@@ -1,6 +1,7 @@
 ''' <summary>
-''' The library's own rules: MySettings (the appSettings files every part reads and writes) and
-''' Tokenizer (the -i/-d/-@ values of a compiler's additional options).
+''' The library's own rules: MySettings (the appSettings files every part reads and writes),
+''' Tokenizer (the -i/-d/-@ values of a compiler's additional options) and VSProjectConverter called
+''' in the add-in's process.
 ''' </summary>
 Public Class LibraryRulesTests
 
@@ -77,6 +78,19 @@ Public Class LibraryRulesTests
         Assert.Equal(New String() {"inc", "C:\My Inc", "fromfile"}, found.Cast(Of String)().ToArray())
         Assert.Empty(props.ExtractAdditionalOptions("/O2 /DX -D Y", "-d"))
         Assert.Empty(New VSCommonLib.Tokenizer("-i").Values("-i"))
+    End Sub
+
+    <Fact>
+    Public Sub CreateQAProject_NoMatchingConfiguration_ClosesTheProjectFile()
+        Dim dir As String = NewDir()
+        FileIO.FileSystem.CopyDirectory(DataDir, dir)
+        Dim name As String = Path.Combine(dir, "lib.prj")
+        Dim conv As New VSCommonLib.VSProjectConverter("QAC", "a.p_a", "c.p_c", "m.p_s", True, dir & "\", False, ".c",
+            New ArrayList From {Path.Combine(dir, "sln", "lib", "lib.vcproj")}, New ArrayList, "", "", "Profile", New ArrayList, "", "",
+            False, False, False, False, "", name, "", Nothing)
+        Assert.Equal(2, conv.CreateQAProject())
+        ' An add-in that converts again in the same process opens the file anew.
+        IO.File.Open(name, FileMode.Open, FileAccess.ReadWrite, FileShare.None).Close()
     End Sub
 
 End Class

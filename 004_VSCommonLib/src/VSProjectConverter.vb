@@ -193,9 +193,9 @@ Public Class VSProjectConverter
     Public Function CreateQAProject() As Integer
         ' Return codes: 0 success, 1 COM or other exception, 2 a single project with no matching
         ' configuration, 3 a project could not be loaded, 4 the project file could not be created,
-        ' 5 a path too long, 6 an analyser personality came back empty. Codes 3 and 6 arrive
-        ' through the ByRef retCode of ListQAPrjStructure, and a later project can overwrite an
-        ' earlier code.
+        ' 5 a path too long, 6 an analyser personality came back empty. Codes 3 and 6, and 1 or 5
+        ' for an exception while listing, arrive through the ByRef retCode of ListQAPrjStructure,
+        ' and a later project can overwrite an earlier code.
         Dim ret As Integer = 0
         Try
             ''looking for the qa project file
@@ -217,7 +217,7 @@ Public Class VSProjectConverter
                 ' Each line reaches the file as soon as it is written, so lines produced before an
                 ' exception are kept.
                 swPrjFile.AutoFlush = True
-            Catch IoExcep As IO.IOException
+            Catch IoExcep As Exception
                 LogFile.WriteLog(IoExcep.ToString)
                 WriteToConsole(IoExcep.ToString)
                 Return 4
@@ -288,6 +288,7 @@ Public Class VSProjectConverter
 
             If nocfg Then
                 WriteToConsole("One project, no configuration.")
+                swPrjFile.Close()
                 Return 2
             End If
 
@@ -895,7 +896,9 @@ Public Class VSProjectConverter
                     End If
                 Next
                 '' end project marker
-                swPrjFile.WriteLine("EndSubProjectMarker")
+                If RealProjectList.Count > 1 Or subSolFld Then
+                    swPrjFile.WriteLine("EndSubProjectMarker")
+                End If
                 '' for a solution folder
                 If subSolFld Then
                     output = outSolFld
@@ -1053,9 +1056,10 @@ Public Class VSProjectConverter
                 swPrjFile.WriteLine("EndSubProjectMarker")
             End If
         Catch e As Exception
-            ' Exceptions are logged and printed, and retCode is not changed here.
+            ' Exceptions are logged and printed, and give retCode 5 for a path too long, else 1.
             LogFile.WriteLog("ListQAPrjStructure: " & e.ToString)
             WriteToConsole("ListQAPrjStructure: " & e.ToString)
+            retCode = If(TypeOf e Is System.IO.PathTooLongException, 5, 1)
         End Try
     End Sub
 
@@ -1134,6 +1138,7 @@ Public Class VSProjectConverter
         Catch e As Exception
             LogFile.WriteLog("ListSolFldProjects: " & e.ToString)
             WriteToConsole("ListSolFldProjects: " + e.ToString)
+            retCode = If(TypeOf e Is System.IO.PathTooLongException, 5, 1)
         End Try
         Return foundVcProjects
     End Function
@@ -1545,7 +1550,7 @@ Public Class VSProjectConverter
 
             ' With build, each solution configuration context marked to build adds its
             ' "Config|Platform" to vcconfList, which then narrows GetProjectConfiguration to those
-            ' names. The solution's VC projects are added to vcprojList once each.
+            ' names, and adds its own VC project to vcprojList once.
             If build Then
                 slCfgs = slnBuild.SolutionConfigurations
                 For index As Integer = 0 To slCfgs.Count - 1
@@ -1577,7 +1582,10 @@ Public Class VSProjectConverter
                             Dim prjVC As VCProject = projCol(i)
                             Dim projName As String = prjVC.ProjectFile
                             If BuildThis Then
-                                BuildThis = ctx.ShouldBuild
+                                ' A context builds only its own project, whose unique name ends
+                                ' with the project's file name.
+                                BuildThis = ctx.ShouldBuild AndAlso System.IO.Path.GetFileName(ctx.ProjectName).Equals( _
+                                    System.IO.Path.GetFileName(projName), StringComparison.OrdinalIgnoreCase)
                             Else
                                 BuildThis = True
                             End If
@@ -1669,7 +1677,7 @@ Public Class VSProjectConverter
                 ' Returns every nested solution folder, each parent before its descendants;
                 ' non-folder items are not included.
                 For Each prjItem As EnvDTE.ProjectItem In prj.ProjectItems
-                    If prjItem.SubProject.Kind.Equals(Constants.vsProjectKindSolutionItems) Then
+                    If (Not prjItem.SubProject Is Nothing) AndAlso (prjItem.SubProject.Kind.Equals(Constants.vsProjectKindSolutionItems)) Then
                         Dim subPrj As EnvDTE.Project = prjItem.SubProject
                         resList.Add(subPrj)
                         Dim subSolFld As ArrayList = GetSolFolderSubProjects(subPrj)
@@ -1895,8 +1903,8 @@ Public Class VSProjectConverter
             '			or all projects from solution with -sln option 
             If found = False Or vcprojList.Count = 0 Then
                 ' Finding no VC project in the solution gives return code 3.
-                WriteToConsole("Cannot find any VC project for " + vcsolutionName(0).ToString + " solution.")
-                LogFile.WriteLog("Cannot find any VC project for " + vcsolutionName(0).ToString + " solution.")
+                WriteToConsole("Cannot find any VC project for " + If(vcsolutionName.Count > 0, vcsolutionName(0).ToString, ideSolName) + " solution.")
+                LogFile.WriteLog("Cannot find any VC project for " + If(vcsolutionName.Count > 0, vcsolutionName(0).ToString, ideSolName) + " solution.")
                 LogFile.WriteLog("Return Code: 3")
                 ret = 3
             End If
