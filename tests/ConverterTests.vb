@@ -250,8 +250,10 @@ Public Class ConverterTests
         Assert.Equal(0, r.Code)
         Dim prj As String = ReadFile(dir, "qaout", "app_QACPP", "app_QACPP.prj")
         Assert.Contains("ProjectConfigFile=", prj)
-        Assert.Contains("FolderName=0_create_Win32Debug", prj)
-        Assert.Contains("FolderName=1_use_Win32Debug", prj)
+        ' app has no precompiled header, so no file is listed in the create and use passes.
+        Assert.DoesNotContain("FolderName=0_create_Win32Debug", prj)
+        Assert.DoesNotContain("FolderName=1_use_Win32Debug", prj)
+        Assert.Contains("FolderName=Win32Debug", prj)
         Assert.Contains("-cpph", ReadFile(dir, "qaout", "app_QACPP", "personalities", "cpph.via"))
         Assert.True(File.Exists(Path.Combine(dir, "qaout", "app_QACPP", "personalities", "app_Win32Debug_create.p_a")))
     End Sub

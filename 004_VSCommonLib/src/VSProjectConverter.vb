@@ -242,9 +242,9 @@ Public Class VSProjectConverter
             If pretok Then
                 '' create settings.via file to store complete options
                 Dim via As String = System.IO.Path.GetFullPath(VsUtills.EvaluatePath(output, False))
-                ' The file is opened in append mode, so a settings.via left by an earlier run
-                ' keeps its old lines and the new ones follow them.
-                settingsFile = New System.IO.StreamWriter(via & "settings.via", True, System.Text.Encoding.Default)
+                ' The file is rewritten, so a settings.via left by an earlier run keeps none of
+                ' its old lines.
+                settingsFile = New System.IO.StreamWriter(via & "settings.via", False, System.Text.Encoding.Default)
                 swPrjFile.WriteLine("ProjectConfigFile=" & output & "settings.via")
                 LogFile.WriteLog("ProjectConfigFile=" & output & "settings.via")
             Else
@@ -1430,8 +1430,8 @@ Public Class VSProjectConverter
                 End If
             End If
 
-            ' Returns True on the first file whose extension is in the filter; non-file items are
-            ' searched recursively.
+            ' Returns True on the first file whose extension is in the filter and, in pretok mode,
+            ' that belongs to the phase create; non-file items are searched recursively.
             For Each item As VCProjectItem In myColItem
                 LogFile.WriteLog("CheckFolderFilter Item: " & item.ItemName)
                 If item.Kind = "VCFile" Then
@@ -1439,9 +1439,8 @@ Public Class VSProjectConverter
                     If Not Array.IndexOf(Split(srcFilter.ToLowerInvariant, ";"), currentFile.Extension.ToLowerInvariant) >= 0 Then
                         Continue For
                     End If
-                    If pretok AndAlso IsSamePrecompilationPhase(currentFile, create, prjDir) Then
-                        contains = True
-                        Return contains
+                    If pretok AndAlso Not IsSamePrecompilationPhase(currentFile, create, prjDir) Then
+                        Continue For
                     End If
                     contains = True
                     Return contains
