@@ -97,9 +97,10 @@ Public Class VSObvitorEnv
         Try
             iniFileName.DocumentName = GetUserAppFile()
             If (product = "QAC") Then
-                ' Normalises to exactly one trailing backslash, e.g. C:\QAC\\ becomes C:\QAC\.
-                retVal = iniFileName.MyGet("QACPath", False).TrimEnd("\"c) & "\"
+                ' A set path gets exactly one trailing backslash, e.g. C:\QAC\\ becomes C:\QAC\.
+                retVal = iniFileName.MyGet("QACPath", False).TrimEnd("\"c)
                 If Not String.IsNullOrEmpty(retVal) Then
+                    retVal &= "\"
                     If (Not System.IO.Directory.Exists(retVal)) Then
                         ' Path and version are cleared together, so IsProduct and Get_QACVersion
                         ' stop reporting the product once its folder is missing.
@@ -109,8 +110,9 @@ Public Class VSObvitorEnv
                     End If
                 End If
             Else
-                retVal = iniFileName.MyGet("QACPPPath", False).TrimEnd("\"c) & "\"
+                retVal = iniFileName.MyGet("QACPPPath", False).TrimEnd("\"c)
                 If Not String.IsNullOrEmpty(retVal) Then
+                    retVal &= "\"
                     If (Not System.IO.Directory.Exists(retVal)) Then
                         iniFileName.MyPut("QACPPPath", "")
                         iniFileName.MyPut("QAC++Version", "")
@@ -293,6 +295,7 @@ Public Class VSObvitorEnv
 
             tempListProdKeys = Registry.ClassesRoot.OpenSubKey("HTTP\\shell\\open\\command\\", False)
             strTemp = CStr(tempListProdKeys.GetValue(""))
+            tempListProdKeys.Close()
             strbrowser = strTemp.Trim(""""c)
             ' The command is cut at its first dot and ".exe" is added back, e.g. "C:\Apps\web.exe"
             ' "%1" gives C:\Apps\web.exe. A command with no dot makes Substring throw, and the
@@ -452,6 +455,7 @@ Public Class VSObvitorEnv
                 End If
                 retVal = RegKey
             End If
+            If MachineListProdKeys IsNot Nothing Then MachineListProdKeys.Close()
 
         Catch ex As Exception
             LogFile.WriteLog("getProdKeyString: " & ex.ToString())
@@ -501,10 +505,12 @@ Public Class VSObvitorEnv
         Dim maxCr As Integer
         Dim idx As Integer
         Dim item As String
-        ' A missing product key makes OpenSubKey return Nothing and this line throw; there is no
-        ' catch here, so the exception reaches the caller (GetListKeys logs it and returns
+        ' A missing product key makes OpenSubKey return Nothing and GetSubKeyNames throw; there is
+        ' no catch here, so the exception reaches the caller (GetListKeys logs it and returns
         ' Nothing).
-        tempListVers = Registry.LocalMachine.OpenSubKey(keyName, False).GetSubKeyNames()
+        Using prodKey As RegistryKey = Registry.LocalMachine.OpenSubKey(keyName, False)
+            tempListVers = prodKey.GetSubKeyNames()
+        End Using
 
         If (tempListVers.Length > 0) Then
             For idx = 0 To tempListVers.Length - 1
@@ -548,6 +554,7 @@ Public Class VSObvitorEnv
                     retVal = retVal & "\"
                 End If
             End If
+            regkey.Close()
 
         Catch ex As Exception
             LogFile.WriteLog("Cannot find registry key for: " & product & " version: " + ver)
