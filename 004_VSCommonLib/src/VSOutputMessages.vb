@@ -137,9 +137,8 @@ Public Class VSOutputMessages
                 pos = msg.IndexOf("(")
                 Dim cmaPos As Integer = msg.IndexOf(",")
                 posLin = msg.Substring(pos + 1, cmaPos - pos - 1)
-                ' Convert.ToInt16 limits the line to 32767. A larger or non-numeric value throws
-                ' and ends in the catch.
-                tskMsg.line = Convert.ToInt16(posLin)
+                ' A non-numeric value throws and ends in the catch.
+                tskMsg.line = Convert.ToInt32(posLin)
                 pos = msg.IndexOf(")")
                 colNum = msg.Substring(cmaPos + 1, pos - cmaPos - 1)
                 tskMsg.col = colNum
@@ -233,7 +232,7 @@ Public Class VSOutputMessages
 
             objErrorTask.Priority = TaskPriority.Normal
             objErrorTask.Category = TaskCategory.BuildCompile
-            objErrorTask.ErrorCategory = CInt(tsk.subcatg)
+            objErrorTask.ErrorCategory = If(tsk.subcatg.EndsWith(TaskErrorCategory.Error.ToString), TaskErrorCategory.Error, TaskErrorCategory.Warning)
 
             ' Connect task to hierarchy item to enable support for error-task
             ' navigation to file and line number.  The "GetProjectOfUniqueName" method
