@@ -144,7 +144,7 @@ Public Class VsUtills
                 Case "2005"
                     strVCProjEngine = My.Resources.vcprojengine05
                 Case "2008"
-                    strVCProjEngine = My.Resources.vcprojengine10
+                    strVCProjEngine = My.Resources.vcprojengine08
                 Case "2010"
                     strVCProjEngine = My.Resources.vcprojengine10
             End Select
@@ -1769,9 +1769,8 @@ Public Class VsUtills
                             If SelItemObj.Project Is Nothing AndAlso _
                                 SelItemObj.ProjectItem.ConfigurationManager IsNot Nothing Then
                                 ' With both products installed, the extension is taken from the
-                                ' text after the first dot of the item name. For example
-                                ' "main.cpp" gives ".cpp", and "a.b.cpp" gives ".b".
-                                fileExt = "." + SelItemObj.Name.Split("."c)(1).ToLower
+                                ' item name. For example "main.cpp" and "a.b.cpp" give ".cpp".
+                                fileExt = System.IO.Path.GetExtension(SelItemObj.Name).ToLower
                                 If VSCommonLib.VSObvitorEnv.ExtInSrcFilter(fileExt, srcFQac) Then
                                     strProduct = "QAC"
                                 End If
@@ -1911,7 +1910,8 @@ Public Class VsUtills
 
     End Function
 
-    '   returns the relative path of the folders in the project that contain the given file
+    '   returns the relative path of the folders in the project that contain the given file, Nothing
+    '   when no folder holds it
     Private Shared Function FindFileFolders(ByRef projitems As ProjectItems, _
                                             ByRef pattern As String) As String
 
@@ -1938,15 +1938,18 @@ Public Class VsUtills
                 End If
 
                 ' Folder names are joined with backslashes, e.g. "Source\" then "Source\Sub\".
+                ' A folder without the file gives Nothing, and the search goes on.
                 folderPath = FindFileFolders(item.ProjectItems, pattern)
-                folderPath = item.Name + "\" + folderPath
-                Return folderPath
+                If folderPath IsNot Nothing Then
+                    folderPath = item.Name + "\" + folderPath
+                    Return folderPath
+                End If
 
             End If
 
         Next
 
-        Return folderPath
+        Return Nothing
 
     End Function
 
@@ -1959,7 +1962,7 @@ Public Class VsUtills
 
 
         Try
-            Dim prjVc As VCProject = GetActiveVCProject(vcprojName)
+            Dim prjVc As VCProject = If(String.IsNullOrEmpty(vcprojName), GetActiveVCProject(), GetVCProjByName(vcprojName))
 
             ' Without a VC project or DTE project, the configuration is read from the active
             ' solution configuration's project contexts.
@@ -2012,7 +2015,7 @@ Public Class VsUtills
 
         If String.IsNullOrEmpty(vcprojName) Then
 
-            prm = dteAddin.Solution.Projects.Item(0)
+            prm = dteAddin.Solution.Projects.Item(1)
 
         Else
 
@@ -2391,7 +2394,7 @@ Public Class VsUtills
         cmpPers = VSCommonLib.VSObvitorEnv.QADllLoc + "qac\" + cmpPersDef
 
         ' for versions greater or equal than 8.1
-        If String.Compare(strVer, "8.1-R") >= 0 Then
+        If Val(strVer) >= 8.1 Then
 
             Dim pathPers As String = qacPath + "personalities\" + cmpPersDef
 
@@ -3218,8 +3221,9 @@ Public Class VsUtills
         If Not IsSameActiveConfiguration() Then
 
             For i = 0 To ClActConfig.Count - 1
-                ' The parts are joined without a separator, e.g. "DebugWin32".
-                activeCfg = activeCfg + ClActConfig(i).ToString
+                ' The parts are joined with "|", e.g. "Debug|Win32", as IsSameActiveConfiguration
+                ' compares them.
+                activeCfg = activeCfg + If(i > 0, "|", "") + ClActConfig(i).ToString
             Next
 
             My.Settings.ActiveConfiguration = activeCfg

@@ -358,6 +358,12 @@ Namespace My.Resources
             End Get
         End Property
 
+        Friend ReadOnly Property vcprojengine08() As String
+            Get
+                Return ResourceManager.GetString("vcprojengine08", resourceCulture)
+            End Get
+        End Property
+
         Friend ReadOnly Property vcprojengine10() As String
             Get
                 Return ResourceManager.GetString("vcprojengine10", resourceCulture)
