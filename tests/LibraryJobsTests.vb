@@ -64,6 +64,20 @@ Public Class LibraryJobsTests
     End Sub
 
     <Fact>
+    Public Sub AnalyseFile_RepositoryOutputFolderIsTheFilesFilter()
+        ' extra.c sits in the second filter, "Header Files", of app.vcproj.
+        File.WriteAllText(Path.Combine(data, "app", "include", "extra.c"), "int extra;" & vbLf)
+        Dim vcproj As String = Path.Combine(data, "app", "app.vcproj")
+        File.WriteAllText(vcproj, File.ReadAllText(vcproj).Replace(".\include\app.h", ".\include\extra.c"))
+        ' The project's settings are the product defaults with repository output checked.
+        File.Copy(Path.Combine(dir, "addin", "qac", "qavs.cfg"), vcproj & ".QACsettings")
+        Dim settings As New VSCommonLib.MySettings()
+        settings.Save_Config_Parameter("CBRepOutput.Checked", "True", vcproj & ".QACsettings")
+        Example("analyse extra.c")
+        Assert.Contains("\Win32Debug\Header Files\""", File.ReadAllText(Path.Combine(user, "Temp", "_QACvs.lst")))
+    End Sub
+
+    <Fact>
     Public Sub ResultsFile_MessagesReachPaneAndErrorList()
         Dim at As String = LongLine(Path.Combine(data, "app", "util.c"))
         Dim atCpp As String = LongLine(Path.Combine(data, "app", "main.cpp"))
@@ -146,6 +160,15 @@ Public Class LibraryJobsTests
     End Sub
 
     <Fact>
+    Public Sub Env_EmptyAnalyserPathLeavesTheProductUnset()
+        Dim ini As String = Path.Combine(dir, "addin", "bin", "QAVSAddin.ini")
+        File.WriteAllText(ini, File.ReadAllText(ini).Replace("key=""QACPath"" value=""" & qa & """", "key=""QACPath"" value="""""))
+        Dim output As String = Example("env lib.c")
+        Assert.Contains("SetObvitorEnv: False", output)
+        Assert.DoesNotContain("QACBIN=", output, StringComparison.OrdinalIgnoreCase)
+    End Sub
+
+    <Fact>
     Public Sub Settings_ReadFromTheProjectSettingsFile()
         Dim output As String = Example("settings lib.c")
         Assert.Contains("VCProjectUserSettings: " & Path.Combine(data, "lib", "lib.vcproj.QACsettings"), output)
@@ -160,6 +183,14 @@ Public Class LibraryJobsTests
         Assert.Contains("GetProduct: QACPP", output)
         Assert.Contains("GetActiveVCProject: " & Path.Combine(data, "app", "app.vcproj"), output)
         Assert.Contains("isSelItemVCFile: True", output)
+    End Sub
+
+    <Fact>
+    Public Sub Selection_ProductOfAFileNameWithTwoDots()
+        File.Copy(Path.Combine(data, "app", "main.cpp"), Path.Combine(data, "app", "main.v2.cpp"))
+        Dim vcproj As String = Path.Combine(data, "app", "app.vcproj")
+        File.WriteAllText(vcproj, File.ReadAllText(vcproj).Replace(".\main.cpp", ".\main.v2.cpp"))
+        Assert.Contains("GetProduct: QACPP", Example("selection main.v2.cpp"))
     End Sub
 
     <Fact>

@@ -1,6 +1,7 @@
 ''' <summary>
-''' The library's own rules: MySettings (the appSettings files every part reads and writes) and
-''' Tokenizer (the -i/-d/-@ values of a compiler's additional options).
+''' The library's own rules: MySettings (the appSettings files every part reads and writes),
+''' the active configuration of a project, and Tokenizer (the -i/-d/-@ values of a compiler's
+''' additional options).
 ''' </summary>
 Public Class LibraryRulesTests
 
@@ -64,6 +65,25 @@ Public Class LibraryRulesTests
 
         Assert.NotEmpty(settings.Save_Config_Parameter("QACPath", "", Path.Combine(folder, "QAVSAddin.ini")))
         Assert.False(Directory.Exists(folder))
+    End Sub
+
+    <Fact>
+    Public Sub ActiveConfiguration_OfTheNamedProjectAndStoredAsCompared()
+        Dim dir As String = NewDir()
+        FileIO.FileSystem.CopyDirectory(DataDir, dir)
+        Dim sln As String = Path.Combine(dir, "sln", "samples.sln")
+        ' The solution's Debug configuration builds lib in Release.
+        File.WriteAllText(sln, File.ReadAllText(sln).Replace("4E02}.Debug|Win32.ActiveCfg = Debug|Win32", "4E02}.Debug|Win32.ActiveCfg = Release|Win32"))
+        Dim dte As New EnvDTE80.DTE2008()
+        dte.Solution.Open(sln)
+        ' The user selected app and asks for lib.
+        dte.SelectedItems.Select(dte.Solution.Projects.Item(1))
+        VSCommonLib.VsUtills.dteAddin = dte
+
+        Assert.Equal(New Object() {"Release", "Win32"}, VSCommonLib.VsUtills.GetActiveProjConfig(Path.Combine(dir, "sln", "lib", "lib.vcproj")).ToArray())
+        VSCommonLib.VsUtills.UpdateActiveConfigAppSettings()
+        Assert.True(VSCommonLib.VsUtills.IsSameActiveConfiguration())
+        VSCommonLib.VsUtills.dteAddin = Nothing
     End Sub
 
     <Fact>
