@@ -164,6 +164,11 @@ Namespace Microsoft.VisualStudio.VCProjectEngine
         End Function
     End Class
 
+    <ProgId("VisualStudio.VCProjectEngine.9.0")>
+    Public Class VCProjectEngineObject2008
+        Inherits VCProjectEngineObject
+    End Class
+
     <ProgId("VisualStudio.VCProjectEngine.10.0")>
     Public Class VCProjectEngineObject2010
         Inherits VCProjectEngineObject
