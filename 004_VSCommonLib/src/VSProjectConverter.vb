@@ -1902,8 +1902,9 @@ Public Class VSProjectConverter
             '			or all projects from solution with -sln option 
             If found = False Or vcprojList.Count = 0 Then
                 ' Finding no VC project in the solution gives return code 3.
-                WriteToConsole("Cannot find any VC project for " + If(vcsolutionName.Count > 0, vcsolutionName(0).ToString, ideSolName) + " solution.")
-                LogFile.WriteLog("Cannot find any VC project for " + If(vcsolutionName.Count > 0, vcsolutionName(0).ToString, ideSolName) + " solution.")
+                Dim solName As String = If(vcsolutionName.Count > 0, vcsolutionName(0).ToString, ideSolName)
+                WriteToConsole("Cannot find any VC project for " + solName + " solution.")
+                LogFile.WriteLog("Cannot find any VC project for " + solName + " solution.")
                 LogFile.WriteLog("Return Code: 3")
                 ret = 3
             End If
