@@ -911,7 +911,7 @@ Public Class VsUtills
                 settings.DocumentName = userPath + product + "\qavs.cfg"
             End If
 
-            strOutputDir = CType(settings.MyGet("TBOutputPath.Text"), String)
+            strOutputDir = settings.MyGet("TBOutputPath.Text")
 
             If String.IsNullOrEmpty(strOutputDir) Then
 
@@ -2540,11 +2540,11 @@ Public Class VsUtills
 
                     ' The enum name is returned, e.g. "compileAsC" or "compileAsCPlusPlus".
                     ' GetProduct matches on these names.
-                    cpa_name = CType(tool.CompileAs, compileAsOptions).ToString
+                    cpa_name = tool.CompileAs.ToString
                 Case "VCCLCompilerTool"
                     tool = CType(VCtoolObj, VCCLCompilerTool)
 
-                    cpa_name = CType(tool.CompileAs, compileAsOptions).ToString
+                    cpa_name = tool.CompileAs.ToString
 
                 Case "VCCLWCEARMCompilerTool"
                     Dim ARMtool As VCProjectWCEPlatformLibrary.VCCLWCEARMCompilerTool
@@ -3064,13 +3064,13 @@ Public Class VsUtills
             If String.IsNullOrEmpty(incl_dir) = False Then
                 ' Entries are split on both comma and semicolon. A path that itself contains a
                 ' comma is split into pieces.
-                includeArr = CType(incl_dir.Split(delim.ToCharArray), String())
+                includeArr = incl_dir.Split(delim.ToCharArray)
 
                 excludedFlds = Nothing
 
                 If Not String.IsNullOrEmpty(exclDirStr) Then
                     exclDirStr = cfg.Evaluate(exclDirStr.Trim())
-                    excludedFlds = CType(exclDirStr.Split(delim.ToCharArray), String())
+                    excludedFlds = exclDirStr.Split(delim.ToCharArray)
                 End If
 
                 ' fill-up ArrayList with excluded dirs from user settings
@@ -3112,7 +3112,7 @@ Public Class VsUtills
                     ' Each entry is evaluated first. An entry whose macros expand to more than one
                     ' path gives tst.Length > 1 and is skipped. An entry that evaluates to empty
                     ' is skipped by the next test.
-                    tst = CType(cfg.Evaluate(includeArr(i).Trim).Split(delim.ToCharArray), String())
+                    tst = cfg.Evaluate(includeArr(i).Trim).Split(delim.ToCharArray)
 
                     ' get project specific directories
 
@@ -3534,7 +3534,7 @@ Public Class VsUtills
                 tstDir = ""
                 cars = Chr(34) + "'"
                 ' PrecompiledHeaderThrough can contain a full path of folder or a relative one
-                pchDir = tool.PrecompiledHeaderThrough.Trim().ToString()
+                pchDir = tool.PrecompiledHeaderThrough.Trim()
                 pchDir = pchDir.Trim(cars.ToCharArray)
                 currPrjDir = prjDirectory.TrimEnd("\"c)
 
