@@ -3332,14 +3332,12 @@ Public Class VsUtills
 
     '   Get configuration option from qacfg file in the user profile
     Public Shared Function GetConfigValueOption(ByVal product As String, ByVal optName As String) As String
-        Dim val As String = ""
         Dim settings As VSCommonLib.MySettings
         settings = New VSCommonLib.MySettings()
         ' Product defaults live in the user profile, in "<user folder><product>\" plus the qacfg
         ' resource file name.
         settings.DocumentName = VSCommonLib.VSObvitorEnv.GetUserAppFolder() + product + "\" + My.Resources.qacfg
-        val = settings.MyGet(optName)
-        Return val
+        Return settings.MyGet(optName)
     End Function
 
     ' update status bar
@@ -3467,11 +3465,9 @@ Public Class VsUtills
 
     '   get addin version
     Public Shared Function GetAddinVersion(ByVal xmlFile As String) As String
-        Dim vers As String = ""
         Dim settings As New VSCommonLib.MySettings()
         settings.DocumentName = xmlFile
-        vers = settings.MyGet("AddinVersion")
-        Return vers
+        Return settings.MyGet("AddinVersion")
     End Function
 
     ' check if the project type is make
