@@ -2954,10 +2954,10 @@ Public Class VsUtills
                                     ByVal cfgName As String, ByRef exclDir As ArrayList) As String
 
         Dim incl_dir As String = ""
-        Dim exclDirTools As String = ""
-        Dim exclDirVs As String = ""
+        Dim referenceDirs As String = ""
+        Dim includeDirs As String = ""
         Dim includeArr() As String = Nothing
-        Dim Inc_dir As String = ""
+        Dim libraryDirs As String = ""
         Dim exclDirStr As String = ""
         Dim delim As String = ",;"
         Dim PlatfActive As String = ""
@@ -2965,14 +2965,14 @@ Public Class VsUtills
         Dim listIncdir As New ArrayList()
         Dim prjDir As String = ""
         Dim currrDir As String = ""
-        Dim collConfig As IVCCollection = Nothing
+        Dim platforms As IVCCollection = Nothing
         Dim cfg As VCConfiguration = Nothing
         Dim coll As IVCCollection = Nothing
 
         Dim i As Integer
         Dim charTrim As String
         Dim platfWinCE As VCProjectWCEPlatformLibrary.VCPlatformWCE
-        Dim folder As VCPlatform
+        Dim platform As VCPlatform
         Dim excludedFlds() As String
         Dim tst() As String
         Dim value As String
@@ -2986,7 +2986,7 @@ Public Class VsUtills
             End If
 
             prjDir = projVC.ProjectDirectory
-            collConfig = CType(projVC.Platforms, IVCCollection)
+            platforms = CType(projVC.Platforms, IVCCollection)
             coll = CType(projVC.Configurations, IVCCollection)
             cfg = CType(coll.Item(cfgName), VCConfiguration)
 
@@ -2996,22 +2996,22 @@ Public Class VsUtills
             If Not VsVersion.Equals(My.Resources.vs10) Then
                 If (PlatfActive).Equals("Win32") Then
 
-                    folder = collConfig.Item("Win32")
-                    If Not folder Is Nothing Then
-                        exclDirVs = folder.IncludeDirectories
-                        incl_dir = folder.ExecutableDirectories
-                        exclDirTools = folder.ReferenceDirectories
-                        Inc_dir = folder.LibraryDirectories
-                        exclDirStr = folder.ExcludeDirectories
+                    platform = platforms.Item("Win32")
+                    If Not platform Is Nothing Then
+                        includeDirs = platform.IncludeDirectories
+                        incl_dir = platform.ExecutableDirectories
+                        referenceDirs = platform.ReferenceDirectories
+                        libraryDirs = platform.LibraryDirectories
+                        exclDirStr = platform.ExcludeDirectories
                     End If
 
                 Else
-                    platfWinCE = collConfig.Item(PlatfActive)
+                    platfWinCE = platforms.Item(PlatfActive)
 
                     If Not platfWinCE Is Nothing Then
 
                         If (Not String.IsNullOrEmpty(platfWinCE.IncludeDirectories)) Then
-                            exclDirVs = platfWinCE.IncludeDirectories
+                            includeDirs = platfWinCE.IncludeDirectories
                         End If
 
                         If Not String.IsNullOrEmpty(platfWinCE.ExecutableDirectories) Then
@@ -3019,11 +3019,11 @@ Public Class VsUtills
                         End If
 
                         If Not String.IsNullOrEmpty(platfWinCE.ReferenceDirectories) Then
-                            exclDirTools = platfWinCE.ReferenceDirectories
+                            referenceDirs = platfWinCE.ReferenceDirectories
                         End If
 
                         If Not String.IsNullOrEmpty(platfWinCE.LibraryDirectories) Then
-                            Inc_dir = platfWinCE.LibraryDirectories
+                            libraryDirs = platfWinCE.LibraryDirectories
                         End If
 
                         If Not String.IsNullOrEmpty(platfWinCE.ExcludeDirectories) Then
@@ -3035,20 +3035,20 @@ Public Class VsUtills
                 End If
 
             Else
-                folder = collConfig.Item(PlatfActive)
-                If Not folder Is Nothing Then
-                    exclDirVs = folder.IncludeDirectories
-                    incl_dir = folder.ExecutableDirectories
-                    exclDirTools = folder.ReferenceDirectories
-                    Inc_dir = folder.LibraryDirectories
-                    exclDirStr = folder.ExcludeDirectories
+                platform = platforms.Item(PlatfActive)
+                If Not platform Is Nothing Then
+                    includeDirs = platform.IncludeDirectories
+                    incl_dir = platform.ExecutableDirectories
+                    referenceDirs = platform.ReferenceDirectories
+                    libraryDirs = platform.LibraryDirectories
+                    exclDirStr = platform.ExcludeDirectories
                 End If
             End If
 
             ' The result is ordered: include, executable, reference, then library directories, in
             ' the variables named here. For example "C:\a" and "C:\b" give "C:\a;C:\b;;". Empty
             ' parts are dropped later.
-            incl_dir = exclDirVs + ";" + incl_dir + ";" + exclDirTools + ";" + Inc_dir
+            incl_dir = includeDirs + ";" + incl_dir + ";" + referenceDirs + ";" + libraryDirs
 
             LogFile.WriteLog("Tool includes: " + incl_dir)
 
