@@ -2112,9 +2112,9 @@ Public Class VsUtills
         Dim pathSourceQacPers As String
         Dim pathSourceQacPersPP As String
 
-        Dim prodInstalled As Boolean = False
-        Dim isQAC As Boolean
-        Dim isQACPP As Boolean
+        Dim noProductFound As Boolean = False
+        Dim qacMissing As Boolean
+        Dim qacppMissing As Boolean
 
         patchCfgFile = VSCommonLib.VSObvitorEnv.GetAddinInitFile()
 
@@ -2128,7 +2128,7 @@ Public Class VsUtills
  
         strUserPath = VSCommonLib.VSObvitorEnv.GetUserAppFolder()
         pathSourceAddinInit = VSCommonLib.VSObvitorEnv.QADllLoc
-        isQAC = False
+        qacMissing = False
 
         If Not System.IO.Directory.Exists(qacPath + "\bin") Then
 
@@ -2138,22 +2138,22 @@ Public Class VsUtills
             ' profile.
             settings.Save_Config_Parameter("QACPath", "", patchCfgFile)
             settings.Save_Config_Parameter("QACVersion", "", patchCfgFile)
-            isQAC = True
+            qacMissing = True
         End If
 
-        isQACPP = False
+        qacppMissing = False
 
         If Not System.IO.Directory.Exists(qacPPPath + "\bin") Then
 
             qacPPPath = ""
             settings.Save_Config_Parameter("QACPPPath", "", patchCfgFile)
             settings.Save_Config_Parameter("QAC++Version", "", patchCfgFile)
-            isQACPP = True
+            qacppMissing = True
         End If
 
         ' True only when neither product was found. SetUserProfile applies defaults only when this
         ' is False.
-        prodInstalled = isQAC And isQACPP
+        noProductFound = qacMissing And qacppMissing
 
         ' paths for source/dest QaAddin.xml file
         pathUserAddinInit = strUserPath + "bin\" + My.Resources.AddinInitFile
@@ -2166,7 +2166,7 @@ Public Class VsUtills
         pathSourceQacPers = pathSourceAddinInit + "qac\qavs.cfg"
         pathSourceQacPersPP = pathSourceAddinInit + "qacpp\qavs.cfg"
 
-        If isQACPP And Not isQAC Then
+        If qacppMissing And Not qacMissing Then
             settings.Save_Config_Parameter("ProductForHeaders.Text", "QAC", pathSourceCfgDlg)
             settings.Save_Config_Parameter("ProductForAnalyseAll.Text", "QAC", pathSourceCfgDlg)
             settings.Save_Config_Parameter("CBAnalyseAll.Checked", "True", pathSourceCfgDlg)
@@ -2181,7 +2181,7 @@ Public Class VsUtills
 
         End If
 
-        If Not isQACPP And isQAC Then
+        If Not qacppMissing And qacMissing Then
             settings.Save_Config_Parameter("ProductForHeaders.Text", "QACPP", pathSourceCfgDlg)
             settings.Save_Config_Parameter("ProductForAnalyseAll.Text", "QACPP", pathSourceCfgDlg)
             settings.Save_Config_Parameter("CBAnalyseAll.Checked", "True", pathSourceCfgDlg)
@@ -2201,7 +2201,7 @@ Public Class VsUtills
         System.IO.File.Delete(pathUserAddinInit)
         System.IO.File.Copy(patchCfgFile, pathUserAddinInit)
 
-        Return prodInstalled
+        Return noProductFound
 
     End Function
 
@@ -2210,7 +2210,7 @@ Public Class VsUtills
         Dim pathSourceCfgDlg As String
         Dim applData As Boolean = False
         Dim userDataUpdated As Boolean = False
-        Dim ProdIns As Boolean = False
+        Dim noProductFound As Boolean = False
         Dim addinInitSource As String
         Dim strAppPath As String
         Dim pathUserAddinInit As String
@@ -2233,13 +2233,13 @@ Public Class VsUtills
             If System.IO.Directory.Exists(strAppPath) Then
 
                 If System.IO.File.Exists(pathUserAddinInit) Then
-                    Dim fileUserAddinInit As String = GetAddinVersion(addinInitSource)
-                    Dim fileAddinInit As String = GetAddinVersion(pathUserAddinInit)
+                    Dim installedAddinVersion As String = GetAddinVersion(addinInitSource)
+                    Dim userAddinVersion As String = GetAddinVersion(pathUserAddinInit)
 
                     ' The add-in version in the installed init file differs from the user copy.
                     ' Both the init file and the dialog config are replaced, and the per-product
                     ' files below are refreshed.
-                    If (Not fileUserAddinInit.Equals(fileAddinInit)) Then
+                    If (Not installedAddinVersion.Equals(userAddinVersion)) Then
 
                         System.IO.File.Delete(pathUserAddinInit)
                         System.IO.File.Copy(addinInitSource, pathUserAddinInit)
@@ -2357,10 +2357,10 @@ Public Class VsUtills
 
             ' Runs after the copies so that CheckProductsInstalled and SetPersDefault edit the
             ' user files that now exist.
-            ProdIns = CheckProductsInstalled()
+            noProductFound = CheckProductsInstalled()
 
             ' If at least one product installed
-            If Not ProdIns Then
+            If Not noProductFound Then
                 ' set default compiler personalities
                 SetPersDefault()
             End If
