@@ -291,10 +291,10 @@ Public Class VsUtills
                 Dim strCmpPers As String = ""
 
                 Dim cfgFile As String
-                Dim strCfgTitle As String = ""
+                Dim vcprojName As String = ""
                 ' The empty name selects the active project's settings. Without one, the user
                 ' profile's qavs.cfg is used.
-                cfgFile = VCProjectUserSettings(strCfgTitle, product)
+                cfgFile = VCProjectUserSettings(vcprojName, product)
 
                 If Not String.IsNullOrEmpty(cfgFile) Then
                     fileRes = cfgFile
@@ -860,7 +860,7 @@ Public Class VsUtills
             If Not String.IsNullOrEmpty(product) Then
                 Dim settings As VSCommonLib.MySettings = New VSCommonLib.MySettings()
                 Dim box As String = "CBBuildProject.Checked"
-                Dim checkCompile As String
+                Dim checkBuild As String
 
                 If String.IsNullOrEmpty(fileName) Then
                     settings.DocumentName = VCProjectUserSettings("", product)
@@ -869,15 +869,15 @@ Public Class VsUtills
                 End If
 
                 ' Same lookup and write-back as GetCBCompile, for the build-project box.
-                checkCompile = settings.MyGet(box)
-                If String.IsNullOrEmpty(checkCompile) Then
-                    checkCompile = GetConfigValueOption(product, box)
-                    If String.IsNullOrEmpty(checkCompile) Then
-                        checkCompile = "False"
+                checkBuild = settings.MyGet(box)
+                If String.IsNullOrEmpty(checkBuild) Then
+                    checkBuild = GetConfigValueOption(product, box)
+                    If String.IsNullOrEmpty(checkBuild) Then
+                        checkBuild = "False"
                     End If
-                    settings.MyPut(box, checkCompile)
+                    settings.MyPut(box, checkBuild)
                 End If
-                Return Convert.ToBoolean(checkCompile)
+                Return Convert.ToBoolean(checkBuild)
             End If
         Catch ex As Exception
             LogFile.WriteLog("Cannot obtain BuildProject option from file: " + fileName + vbNewLine + ex.ToString)
@@ -952,7 +952,7 @@ Public Class VsUtills
 
         Dim strCmpPers As String = ""
         Dim strCmpPersRes As String
-        Dim stdCmpPers As ArrayList
+        Dim act_config As ArrayList
         Dim settings As New VSCommonLib.MySettings()
         Dim strPath As String
         Dim setCmpPers As String
@@ -983,22 +983,22 @@ Public Class VsUtills
 
             End If
 
-            stdCmpPers = Nothing
+            act_config = Nothing
             setCmpPers = ""
             Dim strQaPath As String = VSCommonLib.VSObvitorEnv.GetUserAppFolder()
             Dim cfgCurrPlatform As String = ""
 
             ' if no specific platform is given, take it from the active project configuration
             If String.IsNullOrEmpty(cfgPlatform) Then
-                stdCmpPers = GetActiveProjConfig(vcprojName)
+                act_config = GetActiveProjConfig(vcprojName)
             Else
                 cfgCurrPlatform = cfgPlatform
             End If
 
             ' Item(1) of the active configuration is the platform name. It replaces cfgPlatform
             ' only when cfgPlatform was empty.
-            If (Not stdCmpPers Is Nothing AndAlso stdCmpPers.Count <> 0) Then
-                cfgCurrPlatform = stdCmpPers.Item(1).ToString
+            If (Not act_config Is Nothing AndAlso act_config.Count <> 0) Then
+                cfgCurrPlatform = act_config.Item(1).ToString
             End If
 
             If cfgCurrPlatform.Contains("Win32") Then
@@ -2039,14 +2039,14 @@ Public Class VsUtills
         Dim act_conf As New ArrayList()
         Dim sb As SolutionBuild
         Dim scfg As SolutionConfiguration
-        Dim pdir As VCProject = Nothing
+        Dim prjVc As VCProject = Nothing
 
         Try
             
             If String.IsNullOrEmpty(vcprojName) Then
-                pdir = GetActiveVCProject
+                prjVc = GetActiveVCProject
             Else
-                pdir = GetVCProjByName(vcprojName)
+                prjVc = GetVCProjByName(vcprojName)
             End If
 
 
@@ -2054,14 +2054,14 @@ Public Class VsUtills
 
             ' Returns Nothing when there is no active solution configuration or no project. No
             ' matching context gives an empty list.
-            If (sb.ActiveConfiguration Is Nothing) Or pdir Is Nothing Then
+            If (sb.ActiveConfiguration Is Nothing) Or prjVc Is Nothing Then
                 Return Nothing
             End If
 
             scfg = sb.SolutionConfigurations.Item(sb.ActiveConfiguration.Name)
 
-            Dim custFold As String
-            custFold = System.IO.Path.GetFileName(pdir.ProjectFile).ToUpperInvariant()
+            Dim prjFileName As String
+            prjFileName = System.IO.Path.GetFileName(prjVc.ProjectFile).ToUpperInvariant()
             Dim scc As SolutionContexts = scfg.SolutionContexts
 
             Dim i As Integer
@@ -2073,7 +2073,7 @@ Public Class VsUtills
                 ' Contexts are matched by a case-insensitive file name suffix, e.g. "APP.VCPROJ"
                 ' matches "Sub\App.vcproj". Each match appends another name and platform pair, and
                 ' callers read only the first two items.
-                If cc.ProjectName.ToUpperInvariant().EndsWith(custFold) Then
+                If cc.ProjectName.ToUpperInvariant().EndsWith(prjFileName) Then
 
                     act_conf.Add(cc.ConfigurationName)
                     act_conf.Add(cc.PlatformName)
@@ -2497,7 +2497,7 @@ Public Class VsUtills
 
             Dim tool As VCCLCompilerTool
             Dim VCtoolObj As Object = Nothing
-            Dim fileext As String = ""
+            Dim toolTypeName As String = ""
 
             ' Makefile and unknown configurations have no compiler setting, so the result is "".
             ' GetProduct treats "" as "no file configuration".
@@ -2529,11 +2529,11 @@ Public Class VsUtills
             name_tool = VCtoolObj.GetType.InvokeMember("ToolKind", _
                         BindingFlags.GetProperty, Nothing, VCtoolObj, Nothing).ToString()
 
-            fileext = TypeName(VCtoolObj)
+            toolTypeName = TypeName(VCtoolObj)
 
             ' The tool is identified by its runtime type name. Any type not listed leaves the
             ' result "".
-            Select Case fileext
+            Select Case toolTypeName
 
                 Case "VCCLCompilerToolShim"
                     tool = CType(VCtoolObj, VCCLCompilerTool)
@@ -2702,7 +2702,7 @@ Public Class VsUtills
         Dim strProjNameTst As String = ""
 
         Try
-            Dim prjName As VCProject = Nothing
+            Dim vcProj As VCProject = Nothing
             Dim selItems As SelectedItems = dteAddin.SelectedItems
 
             If SelItem Is Nothing Then
@@ -2711,7 +2711,7 @@ Public Class VsUtills
 
             ' Solution nodes have no project and give "".
             If (isSolutionFolder(SelItem) Or isSolutionRoot(SelItem)) Then
-                prjName = Nothing
+                vcProj = Nothing
                 strProjNameTst = ""
                 LogFile.WriteLog("GetVCProjSelItem: No project")
                 Return strProjNameTst
@@ -2725,7 +2725,7 @@ Public Class VsUtills
 
                     If isVCProject(SelItem.Project) Then
 
-                        prjName = CType(SelItem.Project.Object, VCProject)
+                        vcProj = CType(SelItem.Project.Object, VCProject)
 
                     End If
 
@@ -2739,7 +2739,7 @@ Public Class VsUtills
 
                         If isVCProject(SelItem.ProjectItem.ContainingProject) Then
 
-                            prjName = CType(SelItem.ProjectItem.ContainingProject.Object, VCProject)
+                            vcProj = CType(SelItem.ProjectItem.ContainingProject.Object, VCProject)
 
                         End If
 
@@ -2749,16 +2749,16 @@ Public Class VsUtills
 
                     ElseIf TypeOf SelItem.ProjectItem.Object Is VCFilter Then
 
-                        prjName = CType(SelItem.ProjectItem.ContainingProject.Object, VCProject)
+                        vcProj = CType(SelItem.ProjectItem.ContainingProject.Object, VCProject)
                     End If
 
 
                 End If
 
-                ' If the selection matched no VC project, prjName is Nothing here. The handler
+                ' If the selection matched no VC project, vcProj is Nothing here. The handler
                 ' logs this and the result is "".
-                LogFile.WriteLog("GetVCProjSelItem: " + prjName.Name)
-                strProjNameTst = prjName.ProjectFile
+                LogFile.WriteLog("GetVCProjSelItem: " + vcProj.Name)
+                strProjNameTst = vcProj.ProjectFile
 
             End If
 
