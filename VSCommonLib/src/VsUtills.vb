@@ -291,10 +291,10 @@ Public Class VsUtills
                 Dim strCmpPers As String = ""
 
                 Dim cfgFile As String
-                Dim strCfgTitle As String = ""
+                Dim vcprojName As String = ""
                 ' The empty name selects the active project's settings. Without one, the user
                 ' profile's qavs.cfg is used.
-                cfgFile = VCProjectUserSettings(strCfgTitle, product)
+                cfgFile = VCProjectUserSettings(vcprojName, product)
 
                 If Not String.IsNullOrEmpty(cfgFile) Then
                     fileRes = cfgFile
@@ -860,7 +860,7 @@ Public Class VsUtills
             If Not String.IsNullOrEmpty(product) Then
                 Dim settings As VSCommonLib.MySettings = New VSCommonLib.MySettings()
                 Dim box As String = "CBBuildProject.Checked"
-                Dim checkCompile As String
+                Dim checkBuild As String
 
                 If String.IsNullOrEmpty(fileName) Then
                     settings.DocumentName = VCProjectUserSettings("", product)
@@ -869,15 +869,15 @@ Public Class VsUtills
                 End If
 
                 ' Same lookup and write-back as GetCBCompile, for the build-project box.
-                checkCompile = settings.MyGet(box)
-                If String.IsNullOrEmpty(checkCompile) Then
-                    checkCompile = GetConfigValueOption(product, box)
-                    If String.IsNullOrEmpty(checkCompile) Then
-                        checkCompile = "False"
+                checkBuild = settings.MyGet(box)
+                If String.IsNullOrEmpty(checkBuild) Then
+                    checkBuild = GetConfigValueOption(product, box)
+                    If String.IsNullOrEmpty(checkBuild) Then
+                        checkBuild = "False"
                     End If
-                    settings.MyPut(box, checkCompile)
+                    settings.MyPut(box, checkBuild)
                 End If
-                Return Convert.ToBoolean(checkCompile)
+                Return Convert.ToBoolean(checkBuild)
             End If
         Catch ex As Exception
             LogFile.WriteLog("Cannot obtain BuildProject option from file: " + fileName + vbNewLine + ex.ToString)
@@ -911,7 +911,7 @@ Public Class VsUtills
                 settings.DocumentName = userPath + product + "\qavs.cfg"
             End If
 
-            strOutputDir = CType(settings.MyGet("TBOutputPath.Text"), String)
+            strOutputDir = settings.MyGet("TBOutputPath.Text")
 
             If String.IsNullOrEmpty(strOutputDir) Then
 
@@ -952,7 +952,7 @@ Public Class VsUtills
 
         Dim strCmpPers As String = ""
         Dim strCmpPersRes As String
-        Dim stdCmpPers As ArrayList
+        Dim act_config As ArrayList
         Dim settings As New VSCommonLib.MySettings()
         Dim strPath As String
         Dim setCmpPers As String
@@ -983,22 +983,22 @@ Public Class VsUtills
 
             End If
 
-            stdCmpPers = Nothing
+            act_config = Nothing
             setCmpPers = ""
             Dim strQaPath As String = VSCommonLib.VSObvitorEnv.GetUserAppFolder()
             Dim cfgCurrPlatform As String = ""
 
             ' if no specific platform is given, take it from the active project configuration
             If String.IsNullOrEmpty(cfgPlatform) Then
-                stdCmpPers = GetActiveProjConfig(vcprojName)
+                act_config = GetActiveProjConfig(vcprojName)
             Else
                 cfgCurrPlatform = cfgPlatform
             End If
 
             ' Item(1) of the active configuration is the platform name. It replaces cfgPlatform
             ' only when cfgPlatform was empty.
-            If (Not stdCmpPers Is Nothing AndAlso stdCmpPers.Count <> 0) Then
-                cfgCurrPlatform = stdCmpPers.Item(1).ToString
+            If (Not act_config Is Nothing AndAlso act_config.Count <> 0) Then
+                cfgCurrPlatform = act_config.Item(1).ToString
             End If
 
             If cfgCurrPlatform.Contains("Win32") Then
@@ -2039,14 +2039,14 @@ Public Class VsUtills
         Dim act_conf As New ArrayList()
         Dim sb As SolutionBuild
         Dim scfg As SolutionConfiguration
-        Dim pdir As VCProject = Nothing
+        Dim prjVc As VCProject = Nothing
 
         Try
             
             If String.IsNullOrEmpty(vcprojName) Then
-                pdir = GetActiveVCProject
+                prjVc = GetActiveVCProject
             Else
-                pdir = GetVCProjByName(vcprojName)
+                prjVc = GetVCProjByName(vcprojName)
             End If
 
 
@@ -2054,14 +2054,14 @@ Public Class VsUtills
 
             ' Returns Nothing when there is no active solution configuration or no project. No
             ' matching context gives an empty list.
-            If (sb.ActiveConfiguration Is Nothing) Or pdir Is Nothing Then
+            If (sb.ActiveConfiguration Is Nothing) Or prjVc Is Nothing Then
                 Return Nothing
             End If
 
             scfg = sb.SolutionConfigurations.Item(sb.ActiveConfiguration.Name)
 
-            Dim custFold As String
-            custFold = System.IO.Path.GetFileName(pdir.ProjectFile).ToUpperInvariant()
+            Dim prjFileName As String
+            prjFileName = System.IO.Path.GetFileName(prjVc.ProjectFile).ToUpperInvariant()
             Dim scc As SolutionContexts = scfg.SolutionContexts
 
             Dim i As Integer
@@ -2073,7 +2073,7 @@ Public Class VsUtills
                 ' Contexts are matched by a case-insensitive file name suffix, e.g. "APP.VCPROJ"
                 ' matches "Sub\App.vcproj". Each match appends another name and platform pair, and
                 ' callers read only the first two items.
-                If cc.ProjectName.ToUpperInvariant().EndsWith(custFold) Then
+                If cc.ProjectName.ToUpperInvariant().EndsWith(prjFileName) Then
 
                     act_conf.Add(cc.ConfigurationName)
                     act_conf.Add(cc.PlatformName)
@@ -2112,9 +2112,9 @@ Public Class VsUtills
         Dim pathSourceQacPers As String
         Dim pathSourceQacPersPP As String
 
-        Dim prodInstalled As Boolean = False
-        Dim isQAC As Boolean
-        Dim isQACPP As Boolean
+        Dim noProductFound As Boolean = False
+        Dim qacMissing As Boolean
+        Dim qacppMissing As Boolean
 
         patchCfgFile = VSCommonLib.VSObvitorEnv.GetAddinInitFile()
 
@@ -2128,7 +2128,7 @@ Public Class VsUtills
  
         strUserPath = VSCommonLib.VSObvitorEnv.GetUserAppFolder()
         pathSourceAddinInit = VSCommonLib.VSObvitorEnv.QADllLoc
-        isQAC = False
+        qacMissing = False
 
         If Not System.IO.Directory.Exists(qacPath + "\bin") Then
 
@@ -2138,22 +2138,22 @@ Public Class VsUtills
             ' profile.
             settings.Save_Config_Parameter("QACPath", "", patchCfgFile)
             settings.Save_Config_Parameter("QACVersion", "", patchCfgFile)
-            isQAC = True
+            qacMissing = True
         End If
 
-        isQACPP = False
+        qacppMissing = False
 
         If Not System.IO.Directory.Exists(qacPPPath + "\bin") Then
 
             qacPPPath = ""
             settings.Save_Config_Parameter("QACPPPath", "", patchCfgFile)
             settings.Save_Config_Parameter("QAC++Version", "", patchCfgFile)
-            isQACPP = True
+            qacppMissing = True
         End If
 
         ' True only when neither product was found. SetUserProfile applies defaults only when this
         ' is False.
-        prodInstalled = isQAC And isQACPP
+        noProductFound = qacMissing And qacppMissing
 
         ' paths for source/dest QaAddin.xml file
         pathUserAddinInit = strUserPath + "bin\" + My.Resources.AddinInitFile
@@ -2166,7 +2166,7 @@ Public Class VsUtills
         pathSourceQacPers = pathSourceAddinInit + "qac\qavs.cfg"
         pathSourceQacPersPP = pathSourceAddinInit + "qacpp\qavs.cfg"
 
-        If isQACPP And Not isQAC Then
+        If qacppMissing And Not qacMissing Then
             settings.Save_Config_Parameter("ProductForHeaders.Text", "QAC", pathSourceCfgDlg)
             settings.Save_Config_Parameter("ProductForAnalyseAll.Text", "QAC", pathSourceCfgDlg)
             settings.Save_Config_Parameter("CBAnalyseAll.Checked", "True", pathSourceCfgDlg)
@@ -2181,7 +2181,7 @@ Public Class VsUtills
 
         End If
 
-        If Not isQACPP And isQAC Then
+        If Not qacppMissing And qacMissing Then
             settings.Save_Config_Parameter("ProductForHeaders.Text", "QACPP", pathSourceCfgDlg)
             settings.Save_Config_Parameter("ProductForAnalyseAll.Text", "QACPP", pathSourceCfgDlg)
             settings.Save_Config_Parameter("CBAnalyseAll.Checked", "True", pathSourceCfgDlg)
@@ -2201,7 +2201,7 @@ Public Class VsUtills
         System.IO.File.Delete(pathUserAddinInit)
         System.IO.File.Copy(patchCfgFile, pathUserAddinInit)
 
-        Return prodInstalled
+        Return noProductFound
 
     End Function
 
@@ -2210,7 +2210,7 @@ Public Class VsUtills
         Dim pathSourceCfgDlg As String
         Dim applData As Boolean = False
         Dim userDataUpdated As Boolean = False
-        Dim ProdIns As Boolean = False
+        Dim noProductFound As Boolean = False
         Dim addinInitSource As String
         Dim strAppPath As String
         Dim pathUserAddinInit As String
@@ -2233,13 +2233,13 @@ Public Class VsUtills
             If System.IO.Directory.Exists(strAppPath) Then
 
                 If System.IO.File.Exists(pathUserAddinInit) Then
-                    Dim fileUserAddinInit As String = GetAddinVersion(addinInitSource)
-                    Dim fileAddinInit As String = GetAddinVersion(pathUserAddinInit)
+                    Dim installedAddinVersion As String = GetAddinVersion(addinInitSource)
+                    Dim userAddinVersion As String = GetAddinVersion(pathUserAddinInit)
 
                     ' The add-in version in the installed init file differs from the user copy.
                     ' Both the init file and the dialog config are replaced, and the per-product
                     ' files below are refreshed.
-                    If (Not fileUserAddinInit.Equals(fileAddinInit)) Then
+                    If (Not installedAddinVersion.Equals(userAddinVersion)) Then
 
                         System.IO.File.Delete(pathUserAddinInit)
                         System.IO.File.Copy(addinInitSource, pathUserAddinInit)
@@ -2357,10 +2357,10 @@ Public Class VsUtills
 
             ' Runs after the copies so that CheckProductsInstalled and SetPersDefault edit the
             ' user files that now exist.
-            ProdIns = CheckProductsInstalled()
+            noProductFound = CheckProductsInstalled()
 
             ' If at least one product installed
-            If Not ProdIns Then
+            If Not noProductFound Then
                 ' set default compiler personalities
                 SetPersDefault()
             End If
@@ -2497,7 +2497,7 @@ Public Class VsUtills
 
             Dim tool As VCCLCompilerTool
             Dim VCtoolObj As Object = Nothing
-            Dim fileext As String = ""
+            Dim toolTypeName As String = ""
 
             ' Makefile and unknown configurations have no compiler setting, so the result is "".
             ' GetProduct treats "" as "no file configuration".
@@ -2529,22 +2529,22 @@ Public Class VsUtills
             name_tool = VCtoolObj.GetType.InvokeMember("ToolKind", _
                         BindingFlags.GetProperty, Nothing, VCtoolObj, Nothing).ToString()
 
-            fileext = TypeName(VCtoolObj)
+            toolTypeName = TypeName(VCtoolObj)
 
             ' The tool is identified by its runtime type name. Any type not listed leaves the
             ' result "".
-            Select Case fileext
+            Select Case toolTypeName
 
                 Case "VCCLCompilerToolShim"
                     tool = CType(VCtoolObj, VCCLCompilerTool)
 
                     ' The enum name is returned, e.g. "compileAsC" or "compileAsCPlusPlus".
                     ' GetProduct matches on these names.
-                    cpa_name = CType(tool.CompileAs, compileAsOptions).ToString
+                    cpa_name = tool.CompileAs.ToString
                 Case "VCCLCompilerTool"
                     tool = CType(VCtoolObj, VCCLCompilerTool)
 
-                    cpa_name = CType(tool.CompileAs, compileAsOptions).ToString
+                    cpa_name = tool.CompileAs.ToString
 
                 Case "VCCLWCEARMCompilerTool"
                     Dim ARMtool As VCProjectWCEPlatformLibrary.VCCLWCEARMCompilerTool
@@ -2702,7 +2702,7 @@ Public Class VsUtills
         Dim strProjNameTst As String = ""
 
         Try
-            Dim prjName As VCProject = Nothing
+            Dim vcProj As VCProject = Nothing
             Dim selItems As SelectedItems = dteAddin.SelectedItems
 
             If SelItem Is Nothing Then
@@ -2711,7 +2711,7 @@ Public Class VsUtills
 
             ' Solution nodes have no project and give "".
             If (isSolutionFolder(SelItem) Or isSolutionRoot(SelItem)) Then
-                prjName = Nothing
+                vcProj = Nothing
                 strProjNameTst = ""
                 LogFile.WriteLog("GetVCProjSelItem: No project")
                 Return strProjNameTst
@@ -2725,7 +2725,7 @@ Public Class VsUtills
 
                     If isVCProject(SelItem.Project) Then
 
-                        prjName = CType(SelItem.Project.Object, VCProject)
+                        vcProj = CType(SelItem.Project.Object, VCProject)
 
                     End If
 
@@ -2739,7 +2739,7 @@ Public Class VsUtills
 
                         If isVCProject(SelItem.ProjectItem.ContainingProject) Then
 
-                            prjName = CType(SelItem.ProjectItem.ContainingProject.Object, VCProject)
+                            vcProj = CType(SelItem.ProjectItem.ContainingProject.Object, VCProject)
 
                         End If
 
@@ -2749,16 +2749,16 @@ Public Class VsUtills
 
                     ElseIf TypeOf SelItem.ProjectItem.Object Is VCFilter Then
 
-                        prjName = CType(SelItem.ProjectItem.ContainingProject.Object, VCProject)
+                        vcProj = CType(SelItem.ProjectItem.ContainingProject.Object, VCProject)
                     End If
 
 
                 End If
 
-                ' If the selection matched no VC project, prjName is Nothing here. The handler
+                ' If the selection matched no VC project, vcProj is Nothing here. The handler
                 ' logs this and the result is "".
-                LogFile.WriteLog("GetVCProjSelItem: " + prjName.Name)
-                strProjNameTst = prjName.ProjectFile
+                LogFile.WriteLog("GetVCProjSelItem: " + vcProj.Name)
+                strProjNameTst = vcProj.ProjectFile
 
             End If
 
@@ -2954,10 +2954,10 @@ Public Class VsUtills
                                     ByVal cfgName As String, ByRef exclDir As ArrayList) As String
 
         Dim incl_dir As String = ""
-        Dim exclDirTools As String = ""
-        Dim exclDirVs As String = ""
+        Dim referenceDirs As String = ""
+        Dim includeDirs As String = ""
         Dim includeArr() As String = Nothing
-        Dim Inc_dir As String = ""
+        Dim libraryDirs As String = ""
         Dim exclDirStr As String = ""
         Dim delim As String = ",;"
         Dim PlatfActive As String = ""
@@ -2965,14 +2965,14 @@ Public Class VsUtills
         Dim listIncdir As New ArrayList()
         Dim prjDir As String = ""
         Dim currrDir As String = ""
-        Dim collConfig As IVCCollection = Nothing
+        Dim platforms As IVCCollection = Nothing
         Dim cfg As VCConfiguration = Nothing
         Dim coll As IVCCollection = Nothing
 
         Dim i As Integer
         Dim charTrim As String
         Dim platfWinCE As VCProjectWCEPlatformLibrary.VCPlatformWCE
-        Dim folder As VCPlatform
+        Dim platform As VCPlatform
         Dim excludedFlds() As String
         Dim tst() As String
         Dim value As String
@@ -2986,7 +2986,7 @@ Public Class VsUtills
             End If
 
             prjDir = projVC.ProjectDirectory
-            collConfig = CType(projVC.Platforms, IVCCollection)
+            platforms = CType(projVC.Platforms, IVCCollection)
             coll = CType(projVC.Configurations, IVCCollection)
             cfg = CType(coll.Item(cfgName), VCConfiguration)
 
@@ -2996,22 +2996,22 @@ Public Class VsUtills
             If Not VsVersion.Equals(My.Resources.vs10) Then
                 If (PlatfActive).Equals("Win32") Then
 
-                    folder = collConfig.Item("Win32")
-                    If Not folder Is Nothing Then
-                        exclDirVs = folder.IncludeDirectories
-                        incl_dir = folder.ExecutableDirectories
-                        exclDirTools = folder.ReferenceDirectories
-                        Inc_dir = folder.LibraryDirectories
-                        exclDirStr = folder.ExcludeDirectories
+                    platform = platforms.Item("Win32")
+                    If Not platform Is Nothing Then
+                        includeDirs = platform.IncludeDirectories
+                        incl_dir = platform.ExecutableDirectories
+                        referenceDirs = platform.ReferenceDirectories
+                        libraryDirs = platform.LibraryDirectories
+                        exclDirStr = platform.ExcludeDirectories
                     End If
 
                 Else
-                    platfWinCE = collConfig.Item(PlatfActive)
+                    platfWinCE = platforms.Item(PlatfActive)
 
                     If Not platfWinCE Is Nothing Then
 
                         If (Not String.IsNullOrEmpty(platfWinCE.IncludeDirectories)) Then
-                            exclDirVs = platfWinCE.IncludeDirectories
+                            includeDirs = platfWinCE.IncludeDirectories
                         End If
 
                         If Not String.IsNullOrEmpty(platfWinCE.ExecutableDirectories) Then
@@ -3019,11 +3019,11 @@ Public Class VsUtills
                         End If
 
                         If Not String.IsNullOrEmpty(platfWinCE.ReferenceDirectories) Then
-                            exclDirTools = platfWinCE.ReferenceDirectories
+                            referenceDirs = platfWinCE.ReferenceDirectories
                         End If
 
                         If Not String.IsNullOrEmpty(platfWinCE.LibraryDirectories) Then
-                            Inc_dir = platfWinCE.LibraryDirectories
+                            libraryDirs = platfWinCE.LibraryDirectories
                         End If
 
                         If Not String.IsNullOrEmpty(platfWinCE.ExcludeDirectories) Then
@@ -3035,20 +3035,20 @@ Public Class VsUtills
                 End If
 
             Else
-                folder = collConfig.Item(PlatfActive)
-                If Not folder Is Nothing Then
-                    exclDirVs = folder.IncludeDirectories
-                    incl_dir = folder.ExecutableDirectories
-                    exclDirTools = folder.ReferenceDirectories
-                    Inc_dir = folder.LibraryDirectories
-                    exclDirStr = folder.ExcludeDirectories
+                platform = platforms.Item(PlatfActive)
+                If Not platform Is Nothing Then
+                    includeDirs = platform.IncludeDirectories
+                    incl_dir = platform.ExecutableDirectories
+                    referenceDirs = platform.ReferenceDirectories
+                    libraryDirs = platform.LibraryDirectories
+                    exclDirStr = platform.ExcludeDirectories
                 End If
             End If
 
             ' The result is ordered: include, executable, reference, then library directories, in
             ' the variables named here. For example "C:\a" and "C:\b" give "C:\a;C:\b;;". Empty
             ' parts are dropped later.
-            incl_dir = exclDirVs + ";" + incl_dir + ";" + exclDirTools + ";" + Inc_dir
+            incl_dir = includeDirs + ";" + incl_dir + ";" + referenceDirs + ";" + libraryDirs
 
             LogFile.WriteLog("Tool includes: " + incl_dir)
 
@@ -3064,13 +3064,13 @@ Public Class VsUtills
             If String.IsNullOrEmpty(incl_dir) = False Then
                 ' Entries are split on both comma and semicolon. A path that itself contains a
                 ' comma is split into pieces.
-                includeArr = CType(incl_dir.Split(delim.ToCharArray), String())
+                includeArr = incl_dir.Split(delim.ToCharArray)
 
                 excludedFlds = Nothing
 
                 If Not String.IsNullOrEmpty(exclDirStr) Then
                     exclDirStr = cfg.Evaluate(exclDirStr.Trim())
-                    excludedFlds = CType(exclDirStr.Split(delim.ToCharArray), String())
+                    excludedFlds = exclDirStr.Split(delim.ToCharArray)
                 End If
 
                 ' fill-up ArrayList with excluded dirs from user settings
@@ -3112,7 +3112,7 @@ Public Class VsUtills
                     ' Each entry is evaluated first. An entry whose macros expand to more than one
                     ' path gives tst.Length > 1 and is skipped. An entry that evaluates to empty
                     ' is skipped by the next test.
-                    tst = CType(cfg.Evaluate(includeArr(i).Trim).Split(delim.ToCharArray), String())
+                    tst = cfg.Evaluate(includeArr(i).Trim).Split(delim.ToCharArray)
 
                     ' get project specific directories
 
@@ -3332,14 +3332,12 @@ Public Class VsUtills
 
     '   Get configuration option from qacfg file in the user profile
     Public Shared Function GetConfigValueOption(ByVal product As String, ByVal optName As String) As String
-        Dim val As String = ""
         Dim settings As VSCommonLib.MySettings
         settings = New VSCommonLib.MySettings()
         ' Product defaults live in the user profile, in "<user folder><product>\" plus the qacfg
         ' resource file name.
         settings.DocumentName = VSCommonLib.VSObvitorEnv.GetUserAppFolder() + product + "\" + My.Resources.qacfg
-        val = settings.MyGet(optName)
-        Return val
+        Return settings.MyGet(optName)
     End Function
 
     ' update status bar
@@ -3467,11 +3465,9 @@ Public Class VsUtills
 
     '   get addin version
     Public Shared Function GetAddinVersion(ByVal xmlFile As String) As String
-        Dim vers As String = ""
         Dim settings As New VSCommonLib.MySettings()
         settings.DocumentName = xmlFile
-        vers = settings.MyGet("AddinVersion")
-        Return vers
+        Return settings.MyGet("AddinVersion")
     End Function
 
     ' check if the project type is make
@@ -3534,7 +3530,7 @@ Public Class VsUtills
                 tstDir = ""
                 cars = Chr(34) + "'"
                 ' PrecompiledHeaderThrough can contain a full path of folder or a relative one
-                pchDir = tool.PrecompiledHeaderThrough.Trim().ToString()
+                pchDir = tool.PrecompiledHeaderThrough.Trim()
                 pchDir = pchDir.Trim(cars.ToCharArray)
                 currPrjDir = prjDirectory.TrimEnd("\"c)
 
