@@ -1066,7 +1066,7 @@ Public Class VSProjectConverter
     '' Function to list solution folder projects in the qa project
     Public Shared Function ListSolFldProjects(ByVal prj As EnvDTE.Project, ByRef nocfg As Boolean, ByRef noProj As Boolean, ByRef retCode As Integer, Optional ByVal outSolFld As String = "") As ArrayList
         Dim foundVcProjects As New ArrayList
-        Dim vcProjCount As Integer = 0
+        Dim solFldCount As Integer = 0
         Try
             If Not prj Is Nothing Then
                 If Not prj.ProjectItems Is Nothing Then
@@ -1076,11 +1076,11 @@ Public Class VSProjectConverter
                             If VsUtills.isVCProject(projItem.SubProject) Then
                                 foundVcProjects.Add(projItem.SubProject.FullName)
                             End If
-                            ' vcProjCount counts child solution folders. Any of them opens a
+                            ' solFldCount counts child solution folders. Any of them opens a
                             ' sub-project list even when there are no direct VC projects.
                             If projItem.SubProject.Kind.Equals(Constants.vsProjectKindSolutionItems) Then
-                                '' increase number of vc project in solution folder
-                                vcProjCount = vcProjCount + 1
+                                '' increase number of child solution folders
+                                solFldCount = solFldCount + 1
                             End If
                         End If
                     Next
@@ -1091,7 +1091,7 @@ Public Class VSProjectConverter
                     ' children.
                     foundVcProjects.Add(prj.FullName)
                 End If
-                If foundVcProjects.Count > 0 Or vcProjCount > 0 Then
+                If foundVcProjects.Count > 0 Or solFldCount > 0 Then
                     '' start a new project
                     swPrjFile.WriteLine("StartSubProjectMarker")
                     If foundVcProjects.Count > 0 Then
@@ -1129,7 +1129,7 @@ Public Class VSProjectConverter
                     Next
                 End If
 
-                If foundVcProjects.Count > 0 Or vcProjCount > 0 Then
+                If foundVcProjects.Count > 0 Or solFldCount > 0 Then
                     '' end a project
                     swPrjFile.WriteLine("EndSubProjectMarker")
                     foundVcProjects.Clear()
