@@ -467,17 +467,17 @@ Public Class VSProjectConverter
 
     '' read OptionSettings File
     Private Shared Function GetOptionSettingsFile(ByVal settingsFile As String, ByVal keyName As String) As String
-        Dim personality As String = ""
+        Dim optionValue As String = ""
         '' settings file is an xml file, use MySettings object to extract parameters
         Dim settingsDoc As New MySettings
         ' The settings file is XML, and the stored value may hold macros that EvaluatePath
         ' expands.
         settingsDoc.DocumentName = settingsFile
-        personality = settingsDoc.MyGet(keyName, False)
+        optionValue = settingsDoc.MyGet(keyName, False)
 
-        personality = VsUtills.EvaluatePath(personality, False)
+        optionValue = VsUtills.EvaluatePath(optionValue, False)
 
-        Return personality
+        Return optionValue
     End Function
 
     '' set default personalities file, default source Filter, default file output path.
