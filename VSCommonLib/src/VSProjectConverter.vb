@@ -749,8 +749,7 @@ Public Class VSProjectConverter
             End If
             Dim prj As VCProject = Nothing
             '' get the vc project project engine.
-            Dim prjPath As String = RealProjectList(i).ToString()
-            prj = GetVCProject(prjPath)
+            prj = GetVCProject(RealProjectList(i).ToString())
 
             If Not prj Is Nothing Then
                 vcprojFileName = prj.ProjectFile
@@ -1944,8 +1943,7 @@ Public Class VSProjectConverter
     Public Shared Sub WriteToConsole(ByVal text As String)
 
         ' Messages go to standard error, not standard output.
-        Dim w As IO.TextWriter = Console.Error
-        w.WriteLine(text)
+        Console.Error.WriteLine(text)
     End Sub
 #End Region
 
