@@ -467,17 +467,17 @@ Public Class VSProjectConverter
 
     '' read OptionSettings File
     Private Shared Function GetOptionSettingsFile(ByVal settingsFile As String, ByVal keyName As String) As String
-        Dim personality As String = ""
+        Dim optionValue As String = ""
         '' settings file is an xml file, use MySettings object to extract parameters
         Dim settingsDoc As New MySettings
         ' The settings file is XML, and the stored value may hold macros that EvaluatePath
         ' expands.
         settingsDoc.DocumentName = settingsFile
-        personality = settingsDoc.MyGet(keyName, False)
+        optionValue = settingsDoc.MyGet(keyName, False)
 
-        personality = VsUtills.EvaluatePath(personality, False)
+        optionValue = VsUtills.EvaluatePath(optionValue, False)
 
-        Return personality
+        Return optionValue
     End Function
 
     '' set default personalities file, default source Filter, default file output path.
@@ -749,8 +749,7 @@ Public Class VSProjectConverter
             End If
             Dim prj As VCProject = Nothing
             '' get the vc project project engine.
-            Dim prjPath As String = RealProjectList(i).ToString()
-            prj = GetVCProject(prjPath)
+            prj = GetVCProject(RealProjectList(i).ToString())
 
             If Not prj Is Nothing Then
                 vcprojFileName = prj.ProjectFile
@@ -1066,7 +1065,7 @@ Public Class VSProjectConverter
     '' Function to list solution folder projects in the qa project
     Public Shared Function ListSolFldProjects(ByVal prj As EnvDTE.Project, ByRef nocfg As Boolean, ByRef noProj As Boolean, ByRef retCode As Integer, Optional ByVal outSolFld As String = "") As ArrayList
         Dim foundVcProjects As New ArrayList
-        Dim vcProjCount As Integer = 0
+        Dim solFldCount As Integer = 0
         Try
             If Not prj Is Nothing Then
                 If Not prj.ProjectItems Is Nothing Then
@@ -1076,11 +1075,11 @@ Public Class VSProjectConverter
                             If VsUtills.isVCProject(projItem.SubProject) Then
                                 foundVcProjects.Add(projItem.SubProject.FullName)
                             End If
-                            ' vcProjCount counts child solution folders. Any of them opens a
+                            ' solFldCount counts child solution folders. Any of them opens a
                             ' sub-project list even when there are no direct VC projects.
                             If projItem.SubProject.Kind.Equals(Constants.vsProjectKindSolutionItems) Then
-                                '' increase number of vc project in solution folder
-                                vcProjCount = vcProjCount + 1
+                                '' increase number of child solution folders
+                                solFldCount = solFldCount + 1
                             End If
                         End If
                     Next
@@ -1091,7 +1090,7 @@ Public Class VSProjectConverter
                     ' children.
                     foundVcProjects.Add(prj.FullName)
                 End If
-                If foundVcProjects.Count > 0 Or vcProjCount > 0 Then
+                If foundVcProjects.Count > 0 Or solFldCount > 0 Then
                     '' start a new project
                     swPrjFile.WriteLine("StartSubProjectMarker")
                     If foundVcProjects.Count > 0 Then
@@ -1129,7 +1128,7 @@ Public Class VSProjectConverter
                     Next
                 End If
 
-                If foundVcProjects.Count > 0 Or vcProjCount > 0 Then
+                If foundVcProjects.Count > 0 Or solFldCount > 0 Then
                     '' end a project
                     swPrjFile.WriteLine("EndSubProjectMarker")
                     foundVcProjects.Clear()
@@ -1944,8 +1943,7 @@ Public Class VSProjectConverter
     Public Shared Sub WriteToConsole(ByVal text As String)
 
         ' Messages go to standard error, not standard output.
-        Dim w As IO.TextWriter = Console.Error
-        w.WriteLine(text)
+        Console.Error.WriteLine(text)
     End Sub
 #End Region
 
