@@ -323,8 +323,6 @@ Public Class VCProjectProperties
                     valArr.Add(addVal(i))
                 Next
                 For i As Integer = 0 To valAt.Length - 1
-                    Dim f As String = valAt(i)
-                    f = Path.GetFullPath(f)
                     LogFile.WriteLog(Path.GetFullPath(valAt(i)))
                     Dim stream As New StreamReader(Path.GetFullPath(valAt(i)))
                     Do
@@ -361,7 +359,7 @@ Public Class VCProjectProperties
         Dim incList As New ArrayList
         incStrD = ""
         If Not String.IsNullOrEmpty(compilerTool.FullIncludePath) Then
-            incStrD = compilerTool.FullIncludePath.ToString()
+            incStrD = compilerTool.FullIncludePath
         End If
 
         'remove this simbols from directories path
@@ -420,7 +418,7 @@ Public Class VCProjectProperties
             'IncludeDir
             Dim incStr As String = ""
             If (Not String.IsNullOrEmpty(compilerTool.AdditionalIncludeDirectories)) Then
-                incStr = compilerTool.AdditionalIncludeDirectories.ToString()
+                incStr = compilerTool.AdditionalIncludeDirectories
             End If
             Dim incListOpt As ArrayList
             incListOpt = ExtractAdditionalOptions(compilerTool.AdditionalOptions.ToString(), "-i")
@@ -513,7 +511,7 @@ Public Class VCProjectProperties
                 If name = "VCNMakeTool" Then
                     Dim toolNMake As VCProjectEngine.VCNMakeTool = nmaketool
                     If (toolNMake.IncludeSearchPath IsNot Nothing) Then
-                        NMakeTmp = toolNMake.IncludeSearchPath.ToString()
+                        NMakeTmp = toolNMake.IncludeSearchPath
                     End If
                 End If
                 'remove this simbols from directories path
@@ -529,7 +527,7 @@ Public Class VCProjectProperties
                     For i As Integer = 0 To arrInclude.Length - 1
                         arrInclude(i) = cfg.Evaluate(arrInclude(i).Trim())
                         'also for merged file compiled as c or c++
-                        arrInclude(i) = CType(arrInclude(i), String).Trim(trimSymbolsIncl.ToCharArray())
+                        arrInclude(i) = arrInclude(i).Trim(trimSymbolsIncl.ToCharArray())
                         If Not String.IsNullOrEmpty(arrInclude(i)) Then
                             ' get the full path
                             Dim tmpStr As String = Path.GetFullPath(arrInclude(i)).ToLower(CultureInfo.InvariantCulture)
@@ -574,8 +572,7 @@ Public Class VCProjectProperties
                 Return Nothing
             End If
 
-            Dim prjDir As String = projVCProjectDirectory
-            Directory.SetCurrentDirectory(prjDir)
+            Directory.SetCurrentDirectory(projVCProjectDirectory)
 
             ' if there is options for include directories
             ' create list from includes without checking the existance (-no-stdinc option will not clear this option)
@@ -596,7 +593,7 @@ Public Class VCProjectProperties
                 If tmparr.Length <= 1 Then
                     ' add the evaluated directories to list if are not present in the directory list array
                     arrInclude(i) = cfg.Evaluate(arrInclude(i).Trim())
-                    arrInclude(i) = CType(arrInclude(i), String).Trim(trimSymbols.ToCharArray())
+                    arrInclude(i) = arrInclude(i).Trim(trimSymbols.ToCharArray())
                     If Not String.IsNullOrEmpty(arrInclude(i)) Then
                         inclList.Add(Path.GetFullPath(arrInclude(i)))
                     End If
@@ -641,7 +638,7 @@ Public Class VCProjectProperties
             'get options from compile as
             If Not compilerTool.PreprocessorDefinitions Is Nothing Then
                 'string divided on pieces using deliminators to analyse
-                macroarr = compilerTool.PreprocessorDefinitions.ToString().Split(delimStr.ToCharArray())
+                macroarr = compilerTool.PreprocessorDefinitions.Split(delimStr.ToCharArray())
             End If
             'remove this simbols from define path
             Dim trimSymbolsDef As String = "" & ChrW(39) & ChrW(34) & ChrW(92)
@@ -737,7 +734,7 @@ Public Class VCProjectProperties
                 If name = "VCNMakeTool" Then
                     Dim toolNMake As VCProjectEngine.VCNMakeTool = nmaketool
                     If (toolNMake.PreprocessorDefinitions IsNot Nothing) Then
-                        NMakeTmp = toolNMake.PreprocessorDefinitions.ToString()
+                        NMakeTmp = toolNMake.PreprocessorDefinitions
                     End If
                 End If
                 
@@ -755,7 +752,7 @@ Public Class VCProjectProperties
                     For i As Integer = 0 To macroarr.Length - 1
                         macroarr(i) = cfg.Evaluate(macroarr(i).Trim())
                         'also for merged file compiled as c or c++
-                        macroarr(i) = CType(macroarr(i), String).Trim(trimSymbolsNMake.ToCharArray())
+                        macroarr(i) = macroarr(i).Trim(trimSymbolsNMake.ToCharArray())
                         ' if is already not in the defines array adding it to list
                         If ((Not String.IsNullOrEmpty(macroarr(i)))) Then
                             definesMACROlist.Add(macroarr(i))
@@ -860,7 +857,7 @@ Public Class VCProjectProperties
             Dim valOpt As ArrayList = Nothing
             'extract additional defines from additional options
             If (Not String.IsNullOrEmpty(compilerTool.AdditionalOptions)) Then
-                valOpt = ExtractAdditionalOptions(compilerTool.AdditionalOptions.ToString(), "-d")
+                valOpt = ExtractAdditionalOptions(compilerTool.AdditionalOptions, "-d")
             End If
             If compilerTool.DefaultCharIsUnsigned Then
                 'Calls to _CHAR_UNSIGNED to decide type char 
