@@ -557,8 +557,8 @@ Public Class VCProjectProperties
 
         Try
             If String.IsNullOrEmpty(sysIncludeDir) Then
-                Dim incDir As New ArrayList
-                sysIncludeDir = VsUtills.GetIncludeDirProject(vcproj, cfg.Name, incDir)
+                Dim excludeList As New ArrayList
+                sysIncludeDir = VsUtills.GetIncludeDirProject(vcproj, cfg.Name, excludeList)
                 If String.IsNullOrEmpty(sysIncludeDir) Then
                     LogFile.WriteLog("No tool includes")
                     Return Nothing
@@ -825,12 +825,12 @@ Public Class VCProjectProperties
     ' get Predefined macros used for analyser run
     Public Function GetPredefinedMacros(Optional ByVal propSheet As VCProjectEngine.VCPropertySheet = Nothing) As ArrayList
 
-        Dim macroarrMidl() As String = Nothing
+        Dim macroarrCfg() As String = Nothing
         Dim midlTool As VCProjectEngine.VCMidlTool = Nothing
         Dim listDefines As New ArrayList
         ' Holds the compiler tool's AdditionalOptions; the /GX, /EH and /GZ checks below search this
         ' string.
-        Dim librt As String = ""
+        Dim addOptions As String = ""
         Try
             ' Only ArgumentNullException is absorbed here. Any other failure reaches the outer
             ' handler, which returns Nothing for the whole list.
@@ -848,10 +848,10 @@ Public Class VCProjectProperties
                 End If
 
                 If compilerTool.AdditionalOptions IsNot Nothing Then
-                    librt = compilerTool.AdditionalOptions
+                    addOptions = compilerTool.AdditionalOptions
                 End If
             Catch ex As ArgumentNullException
-                librt = ""
+                addOptions = ""
             End Try
             Dim i As Integer = 0
             Dim valOpt As ArrayList = Nothing
@@ -892,14 +892,14 @@ Public Class VCProjectProperties
                     End If
             End Select
 
-            If (InStr(librt, "/GX") > 0) Or (InStr(librt, "/EH") > 0) Then
+            If (InStr(addOptions, "/GX") > 0) Or (InStr(addOptions, "/EH") > 0) Then
                 'Enable exceptions
                 'Handle exceptions with destructor unwinding in <eh.h>.
                 listDefines.Add("_CPPUNWIND")
             End If
             Dim basicc As Boolean = False
             ' Enable error checking compile.
-            If (InStr(librt, "/GZ") > 0) Then
+            If (InStr(addOptions, "/GZ") > 0) Then
                 basicc = True
             End If
             ' BasicRuntimeChecks, SmallerTypeCheck, Detect64BitPortabilityProblems,
@@ -936,9 +936,9 @@ Public Class VCProjectProperties
             If Not String.IsNullOrEmpty(configMacros) Then
                 ' GetConfigMacros ends every entry with ";", so the trailing one is trimmed first
                 ' to avoid an empty last define. "_AFXDLL;_UNICODE;UNICODE;" yields three entries.
-                macroarrMidl = configMacros.TrimEnd(";").Split(";")
-                For i = 0 To macroarrMidl.Length - 1
-                    listDefines.Add(macroarrMidl(i))
+                macroarrCfg = configMacros.TrimEnd(";").Split(";")
+                For i = 0 To macroarrCfg.Length - 1
+                    listDefines.Add(macroarrCfg(i))
                 Next
             End If
 
@@ -971,35 +971,35 @@ Public Class VCProjectProperties
     Private Shared Function GetConfigMacros(Optional ByVal propSheet As VCProjectEngine.VCPropertySheet = Nothing) As String
 
         Dim definestring As String = ""
-        Dim cfont As VCConfiguration
-        cfont = cfg
+        Dim cfgOrSheet As VCConfiguration
+        cfgOrSheet = cfg
         If (Not propSheet Is Nothing) Then
-            cfont = propSheet
+            cfgOrSheet = propSheet
         End If
         'Calls to _ATL_MIN_CRT to minimize CRT run-time library usage.
-        If cfont.ATLMinimizesCRunTimeLibraryUsage Then
+        If cfgOrSheet.ATLMinimizesCRunTimeLibraryUsage Then
             definestring = definestring + "_ATL_MIN_CRT;"
         End If
         ' Use MFC = USE MFC IN SHARED DLL VALUE 
-        If cfont.useOfMfc = useOfMfc.useMfcDynamic Then
+        If cfgOrSheet.useOfMfc = useOfMfc.useMfcDynamic Then
             definestring = definestring + "_AFXDLL;"
         End If
         'Use of ATL
         ' this value implies a smaller total footprint. 
-        If cfont.useOfATL = useOfATL.useATLStatic Then
+        If cfgOrSheet.useOfATL = useOfATL.useATLStatic Then
             definestring = definestring + "_ATL_STATIC_REGISTRY;"
         End If
         'Use = USE ATL IN DLL VALUE 
-        If cfont.useOfATL = useOfATL.useATLDynamic Then
+        If cfgOrSheet.useOfATL = useOfATL.useATLDynamic Then
             definestring = definestring + "_ATL_DLL;"
         End If
         ' defines for Character Set
-        If cfont.CharacterSet = charSet.charSetMBCS Then
+        If cfgOrSheet.CharacterSet = charSet.charSetMBCS Then
             definestring = definestring + "_MBCS;"
         End If
         'when a Unicode definition is compiled, two predefined macros are automatically defined: _UNICODE 
         ' and UNICODE, with exactly the same meaning.
-        If cfont.CharacterSet = charSet.charSetUnicode Then
+        If cfgOrSheet.CharacterSet = charSet.charSetUnicode Then
             definestring = definestring + "_UNICODE;"
             definestring = definestring + "UNICODE;"
         End If
@@ -1160,7 +1160,7 @@ Public Class VCProjectProperties
     Public Function CreateVSAnalyserPers(ByVal vcproj As VCProjectEngine.VCProject, Optional ByVal onlyFileName As Boolean = False, _
                                          Optional ByVal fileName As String = Nothing, _
                                          Optional ByVal create As pchOption = 0) As String
-        Dim outputPers As ArrayList = New ArrayList
+        Dim fullIncList As ArrayList = New ArrayList
 
 
 
@@ -1195,7 +1195,7 @@ Public Class VCProjectProperties
             ' GetIncludeDir has set the current directory to the project directory.
             ' GetIncludeFullList and GetIncludeSearchPath resolve relative paths against it, so
             ' they must run after it.
-            outputPers = GetIncludeFullList(vcproj)
+            fullIncList = GetIncludeFullList(vcproj)
             addInclSP = New ArrayList
             addInclSP = GetIncludeSearchPath()
 
@@ -1284,14 +1284,14 @@ Public Class VCProjectProperties
                     End If
                 Next
             End If
-            If Not outputPers Is Nothing Then
-                For indexArray = 0 To outputPers.Count - 1
-                    If Not String.IsNullOrEmpty(outputPers(indexArray)) Then
+            If Not fullIncList Is Nothing Then
+                For indexArray = 0 To fullIncList.Count - 1
+                    If Not String.IsNullOrEmpty(fullIncList(indexArray)) Then
                         ' Both lists hold lower-cased full paths, so this skips directories
                         ' already written from addIncludes.
-                        If (addIncludes Is Nothing OrElse addIncludes.IndexOf(outputPers(indexArray)) < 0) Then
-                            sw.WriteLine("-i " & CType(Chr(34), String) & outputPers(indexArray) & CType(Chr(34), String))
-                            LogFile.WriteLog("Includes files: " & outputPers(indexArray))
+                        If (addIncludes Is Nothing OrElse addIncludes.IndexOf(fullIncList(indexArray)) < 0) Then
+                            sw.WriteLine("-i " & CType(Chr(34), String) & fullIncList(indexArray) & CType(Chr(34), String))
+                            LogFile.WriteLog("Includes files: " & fullIncList(indexArray))
                         End If
                     End If
                 Next
