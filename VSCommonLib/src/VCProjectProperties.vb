@@ -139,7 +139,7 @@ Public Class VCProjectProperties
         optionscl.Detect64BitPortabilityProblems = False
         optionscl.OmitDefaultLibName = False
         optionscl.EnableEnhancedInstructionSet = ""
-        optionscl.UsePrecompiledHeader = 0
+        optionscl.UsePrecompiledHeader = pchOption.pchNone
         optionscl.PrecompiledHeaderThrough = ""
         optionscl.FullIncludePath = ""
         Try
@@ -1125,7 +1125,7 @@ Public Class VCProjectProperties
     ' get the file name of personality file
     Public Shared Function GetVSAnlayserFileName(ByVal prjName As String, ByVal platform As String, _
                     ByVal cfgName As String, Optional ByVal fileName As String = Nothing, _
-                    Optional ByVal create As pchOption = 0) As String
+                    Optional ByVal create As pchOption = pchOption.pchNone) As String
 
         ' A given fileName is returned unchanged. Otherwise the name is prjName + "_" + platform +
         ' cfgName, then "_create" or "_use" only when pretok is set, then ".p_a". "App", "Win32"
@@ -1159,7 +1159,7 @@ Public Class VCProjectProperties
     ''' </summary>
     Public Function CreateVSAnalyserPers(ByVal vcproj As VCProjectEngine.VCProject, Optional ByVal onlyFileName As Boolean = False, _
                                          Optional ByVal fileName As String = Nothing, _
-                                         Optional ByVal create As pchOption = 0) As String
+                                         Optional ByVal create As pchOption = pchOption.pchNone) As String
         Dim fullIncList As ArrayList = New ArrayList
 
 
