@@ -53,7 +53,7 @@ Public Class GenerateProject
         Dim success As Boolean = True
         Dim prodVar As String = VsUtills.GetProduct(Nothing, Nothing)
         ' if solutin is unsaved modified
-        Dim solOk As Boolean = CType(VsUtills.dteAddin.Solution, Solution).Saved
+        Dim solOk As Boolean = VsUtills.dteAddin.Solution.Saved
 
         If String.IsNullOrEmpty(prodVar) Then
             LogFile.WriteLog("GenerateProject: Product is Nothing")
@@ -687,7 +687,7 @@ Public Class GenerateProject
             addOptReadFile = ""
             addOptArg = ""
             history = VsUtills.GetCBRepOutput(product, "")
-            Dim solutionName As String = CType(VsUtills.dteAddin.Solution, Solution).FullName
+            Dim solutionName As String = VsUtills.dteAddin.Solution.FullName
 
 
             Dim cfgCollec As IVCCollection
@@ -935,7 +935,7 @@ cleanup:
             End If
 
 
-            Dim solutionName As String = CType(VsUtills.dteAddin.Solution, Solution).FullName
+            Dim solutionName As String = VsUtills.dteAddin.Solution.FullName
             Dim selectedItems As SelectedItems = VsUtills.dteAddin.SelectedItems
 
             ' like clicking on the solution
