@@ -83,10 +83,10 @@ Public Class GenerateProject
             If System.IO.File.Exists(qaprjName) Then
                 LogFile.WriteLog("File exists: " & qaprjName)
 
-                Dim config As Boolean = ModifiedQAConfig(qaprjName, prodVar)
+                Dim configChanged As Boolean = ModifiedQAConfig(qaprjName, prodVar)
                 ' An unsaved solution also counts as changed. solOk was read before the save
                 ' above, so it still reflects the state on entry.
-                If config Or Not solOk Then
+                If configChanged Or Not solOk Then
                     LogFile.WriteLog("File exists, new configuration, analysing mode " & qaprjName)
                     If MessageBox.Show("The configuration for " & qaprjName & " project has changed." & vbCrLf & "Do you want to update the QA project?", VsUtills.VsMessage, _
                                                                                               MessageBoxButtons.YesNo, System.Windows.Forms.MessageBoxIcon.Error) = DialogResult.Yes Then
@@ -373,7 +373,7 @@ Public Class GenerateProject
                 qawFileName = VSObvitorEnv.QADllLoc & "bin\qaw.exe"
                 Dim qaPrjDisplayPath As String = VSObvitorEnv.getProductPath(prodVar) & "bin\prjdsp"
                 Dim argtmp As String = ""
-                Dim argFile As String = ""
+                Dim argMode As String = ""
                 Dim qaFormat As String
                 If prodVar = "QAC" Then
                     qaFormat = My.Resources.qacFormat
@@ -388,10 +388,10 @@ Public Class GenerateProject
                 ' Only AnalyseProject uses "-mode depend" and sets isAnalysing. isAnalysing is
                 ' also passed to Licence.Lock and Licence.Unlock.
                 If action = "AnalyseProject" Then
-                    argFile = " -mode depend "
+                    argMode = " -mode depend "
                     isAnalysing = True
                 Else
-                    argFile = " -mode none "
+                    argMode = " -mode none "
                     isAnalysing = False
                 End If
                 LogFile.WriteLog("Action: " & action)
@@ -401,7 +401,7 @@ Public Class GenerateProject
                 ' Spaces in both paths are escaped with a backslash inside the quoted -maseq
                 ' value. For example, C:\Program Files\x becomes C:\Program\ Files\x.
                 Dim argPjdspd As String = " -maseq " & ControlChars.Quote & EmbededSpaces(qaPrjDisplayPath) & " %Q -html+ %P+ %L+ -file " & EmbededSpaces(resQAPath) & ControlChars.Quote
-                argtmp = prodVar & " -plog  " & argFile
+                argtmp = prodVar & " -plog  " & argMode
 
                 Dim argExtra As String = ""
                 ' Any other modeView adds no mode arguments and leaves modePrjdsp False.
@@ -420,9 +420,9 @@ Public Class GenerateProject
 
                 argtmp = argtmp & " " & ControlChars.Quote & prjName & ControlChars.Quote
                 argtmp = argtmp & " -afe " & ControlChars.Quote & ".*" & ControlChars.Quote & " "
-                Dim projConf As String = VsUtills.GetActiveVCProject("").ProjectFile
+                Dim projFile As String = VsUtills.GetActiveVCProject("").ProjectFile
                 argtmp &= VsUtills.UserOptionsVia(prodVar, True)
-                argtmp = argtmp & VsUtills.GetCmaOption(prodVar, projConf)
+                argtmp = argtmp & VsUtills.GetCmaOption(prodVar, projFile)
                 argtmp = argtmp & argExtra
                 LogFile.WriteLog("qaw args: " & qawFileName & " " & argtmp)
                 ' The product timer is stopped for this run. RunTimer is queued again below only
@@ -654,8 +654,8 @@ Public Class GenerateProject
                 vccfgName = prjConfig(0).ToString() & "|" & prjConfig(1).ToString()
             End If
 
-            Dim sysIncludePath As ArrayList = New ArrayList()
-            Dim sysIncludeDir As String = VsUtills.GetIncludeDirProject(vcProj, vccfgName, sysIncludePath)
+            Dim excludeList As ArrayList = New ArrayList()
+            Dim sysIncludeDir As String = VsUtills.GetIncludeDirProject(vcProj, vccfgName, excludeList)
             Dim vcProjListArg As String = ""
             Dim outputPath As String = VsUtills.GetOutputDir(product, "", False)
             Dim tab As String = GetTab()
@@ -1068,8 +1068,8 @@ cleanup:
         Dim pName As String = IO.Path.GetFileNameWithoutExtension(VsUtills.ProjectConverter(VsUtills.VsVersion))
         ' Blocks until no process named like the converter executable is running. The loop has no
         ' timeout.
-        Dim procName() As System.Diagnostics.Process = System.Diagnostics.Process.GetProcessesByName(pName)
-        Dim nProcName As Integer = procName.Length
+        Dim convProcs() As System.Diagnostics.Process = System.Diagnostics.Process.GetProcessesByName(pName)
+        Dim nProcName As Integer = convProcs.Length
         While (nProcName > 0)
             Dim pr() As System.Diagnostics.Process = System.Diagnostics.Process.GetProcessesByName(pName)
             nProcName = pr.Length
