@@ -139,7 +139,7 @@ Public Class VCProjectProperties
         optionscl.Detect64BitPortabilityProblems = False
         optionscl.OmitDefaultLibName = False
         optionscl.EnableEnhancedInstructionSet = ""
-        optionscl.UsePrecompiledHeader = 0
+        optionscl.UsePrecompiledHeader = pchOption.pchNone
         optionscl.PrecompiledHeaderThrough = ""
         optionscl.FullIncludePath = ""
         Try
@@ -323,8 +323,6 @@ Public Class VCProjectProperties
                     valArr.Add(addVal(i))
                 Next
                 For i As Integer = 0 To valAt.Length - 1
-                    Dim f As String = valAt(i)
-                    f = Path.GetFullPath(f)
                     LogFile.WriteLog(Path.GetFullPath(valAt(i)))
                     Dim stream As New StreamReader(Path.GetFullPath(valAt(i)))
                     Do
@@ -361,7 +359,7 @@ Public Class VCProjectProperties
         Dim incList As New ArrayList
         incStrD = ""
         If Not String.IsNullOrEmpty(compilerTool.FullIncludePath) Then
-            incStrD = compilerTool.FullIncludePath.ToString()
+            incStrD = compilerTool.FullIncludePath
         End If
 
         'remove this simbols from directories path
@@ -420,7 +418,7 @@ Public Class VCProjectProperties
             'IncludeDir
             Dim incStr As String = ""
             If (Not String.IsNullOrEmpty(compilerTool.AdditionalIncludeDirectories)) Then
-                incStr = compilerTool.AdditionalIncludeDirectories.ToString()
+                incStr = compilerTool.AdditionalIncludeDirectories
             End If
             Dim incListOpt As ArrayList
             incListOpt = ExtractAdditionalOptions(compilerTool.AdditionalOptions.ToString(), "-i")
@@ -513,7 +511,7 @@ Public Class VCProjectProperties
                 If name = "VCNMakeTool" Then
                     Dim toolNMake As VCProjectEngine.VCNMakeTool = nmaketool
                     If (toolNMake.IncludeSearchPath IsNot Nothing) Then
-                        NMakeTmp = toolNMake.IncludeSearchPath.ToString()
+                        NMakeTmp = toolNMake.IncludeSearchPath
                     End If
                 End If
                 'remove this simbols from directories path
@@ -529,7 +527,7 @@ Public Class VCProjectProperties
                     For i As Integer = 0 To arrInclude.Length - 1
                         arrInclude(i) = cfg.Evaluate(arrInclude(i).Trim())
                         'also for merged file compiled as c or c++
-                        arrInclude(i) = CType(arrInclude(i), String).Trim(trimSymbolsIncl.ToCharArray())
+                        arrInclude(i) = arrInclude(i).Trim(trimSymbolsIncl.ToCharArray())
                         If Not String.IsNullOrEmpty(arrInclude(i)) Then
                             ' get the full path
                             Dim tmpStr As String = Path.GetFullPath(arrInclude(i)).ToLower(CultureInfo.InvariantCulture)
@@ -559,8 +557,8 @@ Public Class VCProjectProperties
 
         Try
             If String.IsNullOrEmpty(sysIncludeDir) Then
-                Dim incDir As New ArrayList
-                sysIncludeDir = VsUtills.GetIncludeDirProject(vcproj, cfg.Name, incDir)
+                Dim excludeList As New ArrayList
+                sysIncludeDir = VsUtills.GetIncludeDirProject(vcproj, cfg.Name, excludeList)
                 If String.IsNullOrEmpty(sysIncludeDir) Then
                     LogFile.WriteLog("No tool includes")
                     Return Nothing
@@ -574,8 +572,7 @@ Public Class VCProjectProperties
                 Return Nothing
             End If
 
-            Dim prjDir As String = projVCProjectDirectory
-            Directory.SetCurrentDirectory(prjDir)
+            Directory.SetCurrentDirectory(projVCProjectDirectory)
 
             ' if there is options for include directories
             ' create list from includes without checking the existance (-no-stdinc option will not clear this option)
@@ -596,7 +593,7 @@ Public Class VCProjectProperties
                 If tmparr.Length <= 1 Then
                     ' add the evaluated directories to list if are not present in the directory list array
                     arrInclude(i) = cfg.Evaluate(arrInclude(i).Trim())
-                    arrInclude(i) = CType(arrInclude(i), String).Trim(trimSymbols.ToCharArray())
+                    arrInclude(i) = arrInclude(i).Trim(trimSymbols.ToCharArray())
                     If Not String.IsNullOrEmpty(arrInclude(i)) Then
                         inclList.Add(Path.GetFullPath(arrInclude(i)))
                     End If
@@ -641,7 +638,7 @@ Public Class VCProjectProperties
             'get options from compile as
             If Not compilerTool.PreprocessorDefinitions Is Nothing Then
                 'string divided on pieces using deliminators to analyse
-                macroarr = compilerTool.PreprocessorDefinitions.ToString().Split(delimStr.ToCharArray())
+                macroarr = compilerTool.PreprocessorDefinitions.Split(delimStr.ToCharArray())
             End If
             'remove this simbols from define path
             Dim trimSymbolsDef As String = "" & ChrW(39) & ChrW(34) & ChrW(92)
@@ -737,7 +734,7 @@ Public Class VCProjectProperties
                 If name = "VCNMakeTool" Then
                     Dim toolNMake As VCProjectEngine.VCNMakeTool = nmaketool
                     If (toolNMake.PreprocessorDefinitions IsNot Nothing) Then
-                        NMakeTmp = toolNMake.PreprocessorDefinitions.ToString()
+                        NMakeTmp = toolNMake.PreprocessorDefinitions
                     End If
                 End If
                 
@@ -755,7 +752,7 @@ Public Class VCProjectProperties
                     For i As Integer = 0 To macroarr.Length - 1
                         macroarr(i) = cfg.Evaluate(macroarr(i).Trim())
                         'also for merged file compiled as c or c++
-                        macroarr(i) = CType(macroarr(i), String).Trim(trimSymbolsNMake.ToCharArray())
+                        macroarr(i) = macroarr(i).Trim(trimSymbolsNMake.ToCharArray())
                         ' if is already not in the defines array adding it to list
                         If ((Not String.IsNullOrEmpty(macroarr(i)))) Then
                             definesMACROlist.Add(macroarr(i))
@@ -828,12 +825,12 @@ Public Class VCProjectProperties
     ' get Predefined macros used for analyser run
     Public Function GetPredefinedMacros(Optional ByVal propSheet As VCProjectEngine.VCPropertySheet = Nothing) As ArrayList
 
-        Dim macroarrMidl() As String = Nothing
+        Dim macroarrCfg() As String = Nothing
         Dim midlTool As VCProjectEngine.VCMidlTool = Nothing
         Dim listDefines As New ArrayList
         ' Holds the compiler tool's AdditionalOptions; the /GX, /EH and /GZ checks below search this
         ' string.
-        Dim librt As String = ""
+        Dim addOptions As String = ""
         Try
             ' Only ArgumentNullException is absorbed here. Any other failure reaches the outer
             ' handler, which returns Nothing for the whole list.
@@ -851,16 +848,16 @@ Public Class VCProjectProperties
                 End If
 
                 If compilerTool.AdditionalOptions IsNot Nothing Then
-                    librt = compilerTool.AdditionalOptions
+                    addOptions = compilerTool.AdditionalOptions
                 End If
             Catch ex As ArgumentNullException
-                librt = ""
+                addOptions = ""
             End Try
             Dim i As Integer = 0
             Dim valOpt As ArrayList = Nothing
             'extract additional defines from additional options
             If (Not String.IsNullOrEmpty(compilerTool.AdditionalOptions)) Then
-                valOpt = ExtractAdditionalOptions(compilerTool.AdditionalOptions.ToString(), "-d")
+                valOpt = ExtractAdditionalOptions(compilerTool.AdditionalOptions, "-d")
             End If
             If compilerTool.DefaultCharIsUnsigned Then
                 'Calls to _CHAR_UNSIGNED to decide type char 
@@ -895,14 +892,14 @@ Public Class VCProjectProperties
                     End If
             End Select
 
-            If (InStr(librt, "/GX") > 0) Or (InStr(librt, "/EH") > 0) Then
+            If (InStr(addOptions, "/GX") > 0) Or (InStr(addOptions, "/EH") > 0) Then
                 'Enable exceptions
                 'Handle exceptions with destructor unwinding in <eh.h>.
                 listDefines.Add("_CPPUNWIND")
             End If
             Dim basicc As Boolean = False
             ' Enable error checking compile.
-            If (InStr(librt, "/GZ") > 0) Then
+            If (InStr(addOptions, "/GZ") > 0) Then
                 basicc = True
             End If
             ' BasicRuntimeChecks, SmallerTypeCheck, Detect64BitPortabilityProblems,
@@ -939,9 +936,9 @@ Public Class VCProjectProperties
             If Not String.IsNullOrEmpty(configMacros) Then
                 ' GetConfigMacros ends every entry with ";", so the trailing one is trimmed first
                 ' to avoid an empty last define. "_AFXDLL;_UNICODE;UNICODE;" yields three entries.
-                macroarrMidl = configMacros.TrimEnd(";").Split(";")
-                For i = 0 To macroarrMidl.Length - 1
-                    listDefines.Add(macroarrMidl(i))
+                macroarrCfg = configMacros.TrimEnd(";").Split(";")
+                For i = 0 To macroarrCfg.Length - 1
+                    listDefines.Add(macroarrCfg(i))
                 Next
             End If
 
@@ -974,35 +971,35 @@ Public Class VCProjectProperties
     Private Shared Function GetConfigMacros(Optional ByVal propSheet As VCProjectEngine.VCPropertySheet = Nothing) As String
 
         Dim definestring As String = ""
-        Dim cfont As VCConfiguration
-        cfont = cfg
+        Dim cfgOrSheet As VCConfiguration
+        cfgOrSheet = cfg
         If (Not propSheet Is Nothing) Then
-            cfont = propSheet
+            cfgOrSheet = propSheet
         End If
         'Calls to _ATL_MIN_CRT to minimize CRT run-time library usage.
-        If cfont.ATLMinimizesCRunTimeLibraryUsage Then
+        If cfgOrSheet.ATLMinimizesCRunTimeLibraryUsage Then
             definestring = definestring + "_ATL_MIN_CRT;"
         End If
         ' Use MFC = USE MFC IN SHARED DLL VALUE 
-        If cfont.useOfMfc = useOfMfc.useMfcDynamic Then
+        If cfgOrSheet.useOfMfc = useOfMfc.useMfcDynamic Then
             definestring = definestring + "_AFXDLL;"
         End If
         'Use of ATL
         ' this value implies a smaller total footprint. 
-        If cfont.useOfATL = useOfATL.useATLStatic Then
+        If cfgOrSheet.useOfATL = useOfATL.useATLStatic Then
             definestring = definestring + "_ATL_STATIC_REGISTRY;"
         End If
         'Use = USE ATL IN DLL VALUE 
-        If cfont.useOfATL = useOfATL.useATLDynamic Then
+        If cfgOrSheet.useOfATL = useOfATL.useATLDynamic Then
             definestring = definestring + "_ATL_DLL;"
         End If
         ' defines for Character Set
-        If cfont.CharacterSet = charSet.charSetMBCS Then
+        If cfgOrSheet.CharacterSet = charSet.charSetMBCS Then
             definestring = definestring + "_MBCS;"
         End If
         'when a Unicode definition is compiled, two predefined macros are automatically defined: _UNICODE 
         ' and UNICODE, with exactly the same meaning.
-        If cfont.CharacterSet = charSet.charSetUnicode Then
+        If cfgOrSheet.CharacterSet = charSet.charSetUnicode Then
             definestring = definestring + "_UNICODE;"
             definestring = definestring + "UNICODE;"
         End If
@@ -1128,7 +1125,7 @@ Public Class VCProjectProperties
     ' get the file name of personality file
     Public Shared Function GetVSAnlayserFileName(ByVal prjName As String, ByVal platform As String, _
                     ByVal cfgName As String, Optional ByVal fileName As String = Nothing, _
-                    Optional ByVal create As pchOption = 0) As String
+                    Optional ByVal create As pchOption = pchOption.pchNone) As String
 
         ' A given fileName is returned unchanged. Otherwise the name is prjName + "_" + platform +
         ' cfgName, then "_create" or "_use" only when pretok is set, then ".p_a". "App", "Win32"
@@ -1162,8 +1159,8 @@ Public Class VCProjectProperties
     ''' </summary>
     Public Function CreateVSAnalyserPers(ByVal vcproj As VCProjectEngine.VCProject, Optional ByVal onlyFileName As Boolean = False, _
                                          Optional ByVal fileName As String = Nothing, _
-                                         Optional ByVal create As pchOption = 0) As String
-        Dim outputPers As ArrayList = New ArrayList
+                                         Optional ByVal create As pchOption = pchOption.pchNone) As String
+        Dim fullIncList As ArrayList = New ArrayList
 
 
 
@@ -1198,7 +1195,7 @@ Public Class VCProjectProperties
             ' GetIncludeDir has set the current directory to the project directory.
             ' GetIncludeFullList and GetIncludeSearchPath resolve relative paths against it, so
             ' they must run after it.
-            outputPers = GetIncludeFullList(vcproj)
+            fullIncList = GetIncludeFullList(vcproj)
             addInclSP = New ArrayList
             addInclSP = GetIncludeSearchPath()
 
@@ -1287,14 +1284,14 @@ Public Class VCProjectProperties
                     End If
                 Next
             End If
-            If Not outputPers Is Nothing Then
-                For indexArray = 0 To outputPers.Count - 1
-                    If Not String.IsNullOrEmpty(outputPers(indexArray)) Then
+            If Not fullIncList Is Nothing Then
+                For indexArray = 0 To fullIncList.Count - 1
+                    If Not String.IsNullOrEmpty(fullIncList(indexArray)) Then
                         ' Both lists hold lower-cased full paths, so this skips directories
                         ' already written from addIncludes.
-                        If (addIncludes Is Nothing OrElse addIncludes.IndexOf(outputPers(indexArray)) < 0) Then
-                            sw.WriteLine("-i " & CType(Chr(34), String) & outputPers(indexArray) & CType(Chr(34), String))
-                            LogFile.WriteLog("Includes files: " & outputPers(indexArray))
+                        If (addIncludes Is Nothing OrElse addIncludes.IndexOf(fullIncList(indexArray)) < 0) Then
+                            sw.WriteLine("-i " & CType(Chr(34), String) & fullIncList(indexArray) & CType(Chr(34), String))
+                            LogFile.WriteLog("Includes files: " & fullIncList(indexArray))
                         End If
                     End If
                 Next
