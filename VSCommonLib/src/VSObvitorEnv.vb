@@ -90,32 +90,32 @@ Public Class VSObvitorEnv
     Public Shared Function getProductPath(ByVal product As String) As String
 
         Dim retVal As String = ""
-        Dim iniFileName As MySettings = New MySettings()
+        Dim userSettings As MySettings = New MySettings()
         Dim strBinPath As String
         Dim defaultFNme As String
         Dim sdefaultFile As MySettings
         Try
-            iniFileName.DocumentName = GetUserAppFile()
+            userSettings.DocumentName = GetUserAppFile()
             If (product = "QAC") Then
                 ' A set path gets exactly one trailing backslash, e.g. C:\QAC\\ becomes C:\QAC\.
-                retVal = iniFileName.MyGet("QACPath", False).TrimEnd("\"c)
+                retVal = userSettings.MyGet("QACPath", False).TrimEnd("\"c)
                 If Not String.IsNullOrEmpty(retVal) Then
                     retVal &= "\"
                     If (Not System.IO.Directory.Exists(retVal)) Then
                         ' Path and version are cleared together, so IsProduct and Get_QACVersion
                         ' stop reporting the product once its folder is missing.
-                        iniFileName.MyPut("QACPath", "")
-                        iniFileName.MyPut("QACVersion", "")
+                        userSettings.MyPut("QACPath", "")
+                        userSettings.MyPut("QACVersion", "")
                         retVal = ""
                     End If
                 End If
             Else
-                retVal = iniFileName.MyGet("QACPPPath", False).TrimEnd("\"c)
+                retVal = userSettings.MyGet("QACPPPath", False).TrimEnd("\"c)
                 If Not String.IsNullOrEmpty(retVal) Then
                     retVal &= "\"
                     If (Not System.IO.Directory.Exists(retVal)) Then
-                        iniFileName.MyPut("QACPPPath", "")
-                        iniFileName.MyPut("QAC++Version", "")
+                        userSettings.MyPut("QACPPPath", "")
+                        userSettings.MyPut("QAC++Version", "")
                         retVal = ""
                     End If
                 End If
@@ -157,11 +157,11 @@ Public Class VSObvitorEnv
     Private Shared Function IsQAC() As Boolean
         ' Starts as True, so an exception while reading the file reports the product as set.
         Dim retVal As Boolean = True
-        Dim initFileName As MySettings = New MySettings()
+        Dim userSettings As MySettings = New MySettings()
         Dim ver As String = ""
         Try
-            initFileName.DocumentName = GetUserAppFile()
-            ver = initFileName.MyGet("QACVersion", False)
+            userSettings.DocumentName = GetUserAppFile()
+            ver = userSettings.MyGet("QACVersion", False)
             If (String.IsNullOrEmpty(ver)) Then
                 retVal = False
             End If
@@ -178,11 +178,11 @@ Public Class VSObvitorEnv
     ''' <returns>If user set - true else false</returns>
     Private Shared Function IsQACPP() As Boolean
         Dim retVal As Boolean = True
-        Dim initFileName As MySettings = New MySettings()
+        Dim userSettings As MySettings = New MySettings()
         Dim ver As String = ""
         Try
-            initFileName.DocumentName = GetUserAppFile()
-            ver = initFileName.MyGet("QAC++Version", False)
+            userSettings.DocumentName = GetUserAppFile()
+            ver = userSettings.MyGet("QAC++Version", False)
             If (String.IsNullOrEmpty(ver)) Then
                 retVal = False
             End If
@@ -211,17 +211,17 @@ Public Class VSObvitorEnv
     ''' <returns>QAC Version</returns>
     Public Shared Function Get_QACVersion() As String
         Dim retVal As String = Nothing
-        Dim initFileName As MySettings = New MySettings()
+        Dim userSettings As MySettings = New MySettings()
         Try
-            initFileName.DocumentName = GetUserAppFile()
-            retVal = initFileName.MyGet("QACVersion", False)
+            userSettings.DocumentName = GetUserAppFile()
+            retVal = userSettings.MyGet("QACVersion", False)
             If String.IsNullOrEmpty(retVal) Then
                 retVal = Nothing
             Else
                 ' A stored version counts only while getProductPath still finds the folder;
                 ' otherwise the version is erased from the user file as well.
                 If (String.IsNullOrEmpty(getProductPath("QAC"))) Then
-                    initFileName.MyPut("QACVersion", "")
+                    userSettings.MyPut("QACVersion", "")
                     retVal = Nothing
                 End If
             End If
@@ -237,17 +237,17 @@ Public Class VSObvitorEnv
     ''' <returns>QAC++ Version</returns>
     Public Shared Function Get_QACPPVersion() As String
         Dim retVal As String = Nothing
-        Dim initFileName As MySettings = New MySettings()
+        Dim userSettings As MySettings = New MySettings()
         Try
-            initFileName.DocumentName = GetUserAppFile()
-            retVal = initFileName.MyGet("QAC++Version", False)
+            userSettings.DocumentName = GetUserAppFile()
+            retVal = userSettings.MyGet("QAC++Version", False)
             If String.IsNullOrEmpty(retVal) Then
                 retVal = Nothing
             Else
                 ' Same rule as for QAC: the version is dropped and erased when the QAC++ folder no
                 ' longer resolves.
                 If (String.IsNullOrEmpty(getProductPath("QACPP"))) Then
-                    initFileName.MyPut("QAC++Version", "")
+                    userSettings.MyPut("QAC++Version", "")
                     retVal = Nothing
                 End If
             End If
@@ -273,8 +273,8 @@ Public Class VSObvitorEnv
         Dim sOutDir As String
         Try
             Dim listProdEnv As StringDictionary = New StringDictionary()
-            Dim initInFileName As MySettings = New MySettings()
-            initInFileName.DocumentName = VSObvitorEnv.GetAddinInitFile()
+            Dim addinSettings As MySettings = New MySettings()
+            addinSettings.DocumentName = VSObvitorEnv.GetAddinInitFile()
             ' Upper-casing first lets "qac" match the case-sensitive "QAC" test in getProductPath.
             ' It also gives upper-case variable names such as QACPATH.
             product = product.ToUpperInvariant()
@@ -320,7 +320,7 @@ Public Class VSObvitorEnv
             listProdEnv.Add("ELRIFEN_DEFAULT_BROWSER", strbrowser)
 
             ' Taken from the add-in init file, not from the user file.
-            listProdEnv.Add("QAVSADDIN", initInFileName.MyGet("AddinPath", False))
+            listProdEnv.Add("QAVSADDIN", addinSettings.MyGet("AddinPath", False))
 
             For Each item In listProdEnv
                 vskey = CStr(item.Key)
