@@ -265,7 +265,7 @@ Public Class VSObvitorEnv
         Dim strBinPath As String, strproductpath As String
         Dim strOrgBinPath As String
         Dim strbrowser As String
-        Dim tempListProdKeys As RegistryKey
+        Dim browserKey As RegistryKey
 
         Dim strTemp As String
         Dim item As System.Collections.DictionaryEntry
@@ -293,9 +293,9 @@ Public Class VSObvitorEnv
                 Environment.SetEnvironmentVariable("PATH", strBinPath)
             End If
 
-            tempListProdKeys = Registry.ClassesRoot.OpenSubKey("HTTP\\shell\\open\\command\\", False)
-            strTemp = CStr(tempListProdKeys.GetValue(""))
-            tempListProdKeys.Close()
+            browserKey = Registry.ClassesRoot.OpenSubKey("HTTP\\shell\\open\\command\\", False)
+            strTemp = CStr(browserKey.GetValue(""))
+            browserKey.Close()
             strbrowser = strTemp.Trim(""""c)
             ' The command is cut at its first dot and ".exe" is added back, e.g. "C:\Apps\web.exe"
             ' "%1" gives C:\Apps\web.exe. A command with no dot makes Substring throw, and the
@@ -501,7 +501,7 @@ Public Class VSObvitorEnv
     Public Shared Function ListKeys(ByVal minSup As String, ByVal maxSup As String, ByVal keyName As String) As ArrayList
         Dim listVers As ArrayList = New ArrayList()
         Dim tempListVers As String()
-        Dim i As Integer
+        Dim minCr As Integer
         Dim maxCr As Integer
         Dim idx As Integer
         Dim item As String
@@ -517,9 +517,9 @@ Public Class VSObvitorEnv
                 item = tempListVers(idx)
                 ' Comparison is by text, not by number, and both bounds are inclusive, so "10.0"
                 ' sorts before "7.0" and falls outside a range of "7.0" to "9.9".
-                i = String.Compare(item, minSup)
+                minCr = String.Compare(item, minSup)
                 maxCr = String.Compare(item, maxSup)
-                If (i >= 0) And (maxCr <= 0) Then
+                If (minCr >= 0) And (maxCr <= 0) Then
                     listVers.Add(item)
                 End If
             Next
