@@ -261,11 +261,11 @@ Public Class CommandsQA
             Return
         End If
 
-        Dim startTimer As Boolean
+        Dim dispMode As Boolean
         ' Only the first product that gets its environment set clears the output window and error
         ' list. A second product in the same run appends to them.
         stauts = True
-        startTimer = False
+        dispMode = False
 
         ' Saves open editors so the tool analyses what is on screen, not stale files on disk.
         VsUtills.SaveOpenDocuments()
@@ -307,7 +307,7 @@ Public Class CommandsQA
                         ' " instead.
                         cmdline = qaproduct & " -plog  " & viewAndMode & action & " -via " & compOptions & " -list " & partialFilelist
 
-                        ' In " -disp " mode a product-specific message format is added. startTimer
+                        ' In " -disp " mode a product-specific message format is added. dispMode
                         ' then marks task lines in the pane and lets the Error List open after the
                         ' run.
                         If (viewAndMode = " -disp ") Then
@@ -316,17 +316,17 @@ Public Class CommandsQA
                             Else
                                 cmdline = cmdline & " -m+ " & My.Resources.qacppFormat
                             End If
-                            startTimer = True
+                            dispMode = True
                         End If
 
                         cmdline = cmdline & " -afe "".*"" "
-                        Dim wasCreateProject As Boolean
-                        wasCreateProject = True
+                        Dim waitForPersonality As Boolean
+                        waitForPersonality = True
                         ' _qavs.temp.p_a is deleted at the start of AnalyseFile. This loop spins
                         ' until the file exists again and has no delay or exit of its own.
-                        While (wasCreateProject)
+                        While (waitForPersonality)
                             If (File.Exists(userAppDir & "_qavs.temp.p_a")) Then
-                                wasCreateProject = False
+                                waitForPersonality = False
                             End If
                         End While
 
@@ -380,8 +380,8 @@ Public Class CommandsQA
                             ' can fill up and stop qaw.
                             Dim stdErrorRead As Tasks.Task(Of String) = sOutput2.ReadToEndAsync()
                             Dim stdErrorText, line1 As String
-                            Dim tskNoPerFile As Integer
-                            tskNoPerFile = 0
+                            Dim taskMarkerPos As Integer
+                            taskMarkerPos = 0
                             ' tskNo is shared and reset for each product. Its value after the run
                             ' decides whether the Error List is opened.
                             tskNo = 0
@@ -393,10 +393,10 @@ Public Class CommandsQA
                             ' Otherwise it runs until standard output reaches end of stream.
                             While (Not (line1 Is Nothing) And ToolBar.thrRunning)
                                 line1 = LTrim(line1)
-                                tskNoPerFile = VSOutputMessages.LinePutTaskList(line1)
+                                taskMarkerPos = VSOutputMessages.LinePutTaskList(line1)
 
                                 If Not String.IsNullOrEmpty(line1) Then
-                                    If tskNoPerFile > 0 And startTimer Then
+                                    If taskMarkerPos > 0 And dispMode Then
                                         VSOutputMessages.WriteToQAPane(qaproduct & " Output", line1, True)
                                     Else
                                         VSOutputMessages.WriteToQAPane(qaproduct & " Output", line1, False)
@@ -422,7 +422,7 @@ Public Class CommandsQA
 
                             WriteFileListLongPath(qaproduct)
 
-                            If (startTimer And tskNo > 0) Then
+                            If (dispMode And tskNo > 0) Then
                                 VsUtills.dteAddin.ExecuteCommand("View.ErrorList", "")
                                 LogFile.WriteLog("FlushTaskListItems")
                             End If
