@@ -242,8 +242,7 @@ Public Class CommandsQA
         copyFileList = CreateFileList()
         If resLists = 1 Then
             ToolBar.OnOffButtons(False, False, False, False, False, False, False, True, False)
-            Dim dteStatusBar As EnvDTE.StatusBar = VsUtills.dteAddin.StatusBar
-            dteStatusBar.Text = ""
+            VsUtills.dteAddin.StatusBar.Text = ""
             LogFile.WriteLog("No product for analysis. Toolbar was not correctly disable")
             ToolBar.thrRunning = False
             ToolBar.ButtonsEnable()

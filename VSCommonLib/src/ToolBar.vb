@@ -50,7 +50,7 @@ Public Class ToolBar
     End Function
 
     Private Shared Sub Button_Click(ByVal Ctrl As CommandBarButton, ByRef CancelDefault As Boolean)
-        CommandsQA.DoAction = CStr(Ctrl.Tag)
+        CommandsQA.DoAction = Ctrl.Tag
         thrRunning = True
         ButtonsEnable()
         thrAction = New Thread(AddressOf RunAction)

@@ -65,12 +65,10 @@ Public Class VSObvitorEnv
     ''' </summary>
     ''' <returns>User config folder</returns>
     Public Shared Function GetUserAppFolder() As String
-        Dim sAppPath As String = ""
         Dim appFolder As String = "\ELRIFEN\" & VsUtills.ProductName & "\"
         ' Example: <Documents>\ELRIFEN\<ProductName>\, ending in a backslash so "bin\" can be
         ' appended.
-        sAppPath = Environment.GetFolderPath(Environment.SpecialFolder.Personal) & appFolder
-        Return sAppPath
+        Return Environment.GetFolderPath(Environment.SpecialFolder.Personal) & appFolder
     End Function
 
     ''' <summary>

@@ -116,7 +116,6 @@ Public Class VSOutputMessages
         Dim posLin As String
         Dim tskMsg As New TaskMessage
 
-        Dim email As String = Nothing
         Try
             If msg.Contains("QC") Or msg.Contains("QP") Then
 
@@ -206,7 +205,7 @@ Public Class VSOutputMessages
         ' Set the provider name and initialize the provider GUID
         m_objErrorListProvider.ProviderName = "QA C/C++ Error List Provider"
         ' A new GUID on every call, so each initialization registers a distinct provider.
-        m_objErrorListProvider.ProviderGuid = New Guid(Guid.NewGuid.ToString())
+        m_objErrorListProvider.ProviderGuid = Guid.NewGuid()
 
         ' Make sure the error list window is visible to the user
         m_objErrorListProvider.Show()
