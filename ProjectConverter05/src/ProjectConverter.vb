@@ -534,7 +534,7 @@ Partial Friend Class ProjectConverter
                 ' The per-project settings file sits next to the project; for example,
                 ' C:\p\a.vcxproj with product QAC gives C:\p\a.vcxproj.QACsettings.
                 ' VCProjectUserSettings is called only when that file is absent.
-                userPrjSettingsFname = CStr(vcprojList.Item(i) & "." & product & "settings")
+                userPrjSettingsFname = vcprojList.Item(i) & "." & product & "settings"
                 If Not IO.File.Exists(userPrjSettingsFname) Then
                     prjSettingsRef = VSProjectConverter.GetVCProject(CType(vcprojList.Item(i), String))
                     VsUtills.VCProjectUserSettings(CType(vcprojList.Item(i), String), product, prjSettingsRef, vccfgName, False)

@@ -244,7 +244,7 @@ Partial Class ProjectConverter
                             Main = 3
                             Exit Function
                         Else
-                            projDir = CStr(System.IO.Path.GetDirectoryName(System.IO.Path.GetFullPath(ideSolName)))
+                            projDir = System.IO.Path.GetDirectoryName(System.IO.Path.GetFullPath(ideSolName))
                             isSol = True
                         End If
                     End If
@@ -269,7 +269,7 @@ Partial Class ProjectConverter
                 ' The settings file sits beside the project file. For example, C:\p\a.vcproj with
                 ' product QAC gives C:\p\a.vcproj.QACsettings. It is generated only when absent,
                 ' so an existing one is never rewritten here.
-                Dim userSettingsFile As String = CStr(vcprojList.Item(projIndex) & "." & product & "settings")
+                Dim userSettingsFile As String = vcprojList.Item(projIndex) & "." & product & "settings"
                 If Not System.IO.File.Exists(userSettingsFile) Then
 
                     Dim vcProj1 As VCProject = VSCommonLib.VSProjectConverter.GetVCProject(CStr(vcprojList.Item(projIndex)))
@@ -601,7 +601,7 @@ Partial Class ProjectConverter
                 VSPers = System.IO.Path.GetFullPath(args(argIndex + 1))
 
             ElseIf args(argIndex) = "--sysinclude" Then
-                sysIncludeDir = CStr(args(argIndex + 1))
+                sysIncludeDir = args(argIndex + 1)
                 argIndex = argIndex + 1
             ElseIf args(argIndex) = "--name" Then
 
@@ -624,11 +624,11 @@ Partial Class ProjectConverter
                 ' This always overwrites the default and yields four parts, e.g. 2.0.0.0.
                 asembVer = an.Version.Major & "." & an.Version.Minor & "." & an.Version.Build & "." & an.Version.Revision
 
-                Dim messageOUT As String = CStr("" & vbCrLf & _
+                Dim messageOUT As String = "" & vbCrLf & _
                                     "Project Converter " & asembVer & " for " & Tstamp & vbCrLf & _
                                     "Converts VC " & vsVer & " Projects to QA C/C++ projects." & vbCrLf & _
                                     "Copyright (c) Example Tools 2012" & vbCrLf & vbCrLf & _
-                                    usage)
+                                    usage
 
                 WriteToConsole(messageOUT)
                 ver = True
@@ -756,7 +756,7 @@ Partial Class ProjectConverter
     Public Shared Sub CloseDTE()
         Try
             If Not dteObject Is Nothing Then
-                CType(sln, EnvDTE._Solution).Close(False)
+                sln.Close(False)
                 dteObject.Quit()
             End If
             MessageFilter.Revoke()
