@@ -366,9 +366,7 @@ Partial Friend Class ProjectConverter
     ''' All console text, including the usage and return code lines, goes to standard error.
     ''' </summary>
     Public Shared Sub WriteToConsole(ByVal text As String)
-        Dim w As IO.TextWriter
-        w = Console.Error
-        w.WriteLine(text)
+        Console.Error.WriteLine(text)
     End Sub
 
     ' ------------

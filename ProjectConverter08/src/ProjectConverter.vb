@@ -786,8 +786,7 @@ Partial Class ProjectConverter
     ''' All console output, including the return-code lines, goes to standard error.
     ''' </summary>
     Public Shared Sub WriteToConsole(ByVal text As String)
-        Dim cons As IO.TextWriter = Console.Error
-        cons.WriteLine(text)
+        Console.Error.WriteLine(text)
     End Sub
 
 End Class

@@ -619,8 +619,7 @@ Partial Class ProjectConverter
     ''' All messages, including return codes, go to standard error. Standard output is not used.
     ''' </summary>
     Public Shared Sub WriteToConsole(ByVal text As String)
-        Dim errOut As TextWriter = Console.Error
-        errOut.WriteLine(text)
+        Console.Error.WriteLine(text)
     End Sub
 End Class
 
