@@ -446,14 +446,14 @@ Partial Friend Class ProjectConverter
             End If
 
             'Check the parameters 
-            Dim params As String = InitiateVariables(args)
+            Dim missingParams As String = InitiateVariables(args)
             ' With --ver, the missing-option message is replaced by exit code 0. When all
             ' required options are present, --ver does not stop the run.
-            If params IsNot Nothing Then
+            If missingParams IsNot Nothing Then
                 If ver Then
                     Return 0
                 Else
-                    WriteToConsole(params & vbCrLf & usage)
+                    WriteToConsole(missingParams & vbCrLf & usage)
                     WriteToConsole("Return Code: 2")
                     Return 2
                 End If

@@ -334,20 +334,20 @@ Partial Class ProjectConverter
                 End If
             End If
 
-            Dim vcProj As VSCommonLib.VSProjectConverter = New VSCommonLib.VSProjectConverter(product, AnlPersOpt, CompPersOpt, MsgPersOpt, usrAnlPers, _
+            Dim vsPrjConv As VSCommonLib.VSProjectConverter = New VSCommonLib.VSProjectConverter(product, AnlPersOpt, CompPersOpt, MsgPersOpt, usrAnlPers, _
                                                                                                destPath, repOutput, srcFilterOpt, vcprojList, vcsolutionName, _
                                                                                                tab, indent, vccfgName, vcconfList, settingsFileName, anlAddOptFileName, _
                                                                                                pretok, build, buildProject, onlyVSPers, sysIncludeDir, qaPrjName, ideSolName, sln, logfileName)
 
-            vcProj.SetLogFileName(logfileName)
+            vsPrjConv.SetLogFileName(logfileName)
 
-            vcProj.EliminateSubProjects()
+            vsPrjConv.EliminateSubProjects()
 
             If Not sln Is Nothing Then
 
                 Dim pRes As Integer = 0
 
-                pRes = vcProj.GetArgsVCProjectList(argvcprojList)
+                pRes = vsPrjConv.GetArgsVCProjectList(argvcprojList)
 
                 ' A result of 3 from building the argument project list ends the run with code 3.
                 ' No message is printed here.
@@ -357,7 +357,7 @@ Partial Class ProjectConverter
                     Exit Function
                 End If
 
-                vcProj.SetArgVCProjList(argvcprojList)
+                vsPrjConv.SetArgVCProjList(argvcprojList)
             Else
                 If vcprojList.Count = 0 And argvcprojList.Count = 0 And vcsolutionName.Count > 0 Then
                     If isSol Then
@@ -397,8 +397,8 @@ Partial Class ProjectConverter
             ' own codes 1 to 7. A result of 0 becomes 10, which is mapped back to 0 below, and a
             ' result of 2 becomes 12. Unlisted results keep their shifted value as the process
             ' exit code.
-            rCode = vcProj.CreateQAProject() + 10
-            qaPrjName = vcProj.getQAName()
+            rCode = vsPrjConv.CreateQAProject() + 10
+            qaPrjName = vsPrjConv.getQAName()
 
             Select Case rCode
                 Case 10

@@ -115,17 +115,17 @@ Partial Class ProjectConverter
                 End If
             End If
             Dim basePath As String = ""
-            Dim projList As New ArrayList()
+            Dim slnNotExists As New ArrayList()
             isSol = False
             For i As Integer = 0 To vcsolutionName.Count - 1
                 If vcsolutionName.Item(i).ToString().ToLowerInvariant().EndsWith(".sln") Then
                     vcsolutionName.Item(i) = Path.GetFullPath(vcsolutionName.Item(i))
                 End If
                 If (Not File.Exists(vcsolutionName.Item(i))) Then
-                    projList.Add(vcsolutionName.Item(i))
+                    slnNotExists.Add(vcsolutionName.Item(i))
                 Else
                     ' Only an existing file whose extension is ".sln" in any case marks the run as a
-                    ' solution run. Entries that are not existing files are collected in projList
+                    ' solution run. Entries that are not existing files are collected in slnNotExists
                     ' as folders.
                     If Path.GetExtension(vcsolutionName.Item(i)).Equals(".sln", StringComparison.OrdinalIgnoreCase) Then
                         isSol = True
@@ -146,8 +146,8 @@ Partial Class ProjectConverter
             ' with --vc are cleared. --vc is therefore ignored whenever an existing .sln was
             ' found.
             If (isSol) Then
-                For j As Integer = 0 To projList.Count - 1
-                    vcsolutionName.Remove(projList.Item(j))
+                For j As Integer = 0 To slnNotExists.Count - 1
+                    vcsolutionName.Remove(slnNotExists.Item(j))
                 Next
                 argvcprojList.Clear()
                 vcprojList.Clear()
@@ -175,7 +175,7 @@ Partial Class ProjectConverter
                 End If
             End If
 
-            projList.Clear()
+            slnNotExists.Clear()
 
             If (vcsolutionName.Count = 0 And vcprojList.Count = 0) Then
                 WriteToConsole("Cannot find any VC projects in the arguments list")
@@ -366,7 +366,7 @@ Partial Class ProjectConverter
     End Sub
 
     Private Shared Function InitiateVariables(ByVal args() As String) As String
-        Dim fileNameOK As Boolean = False
+        Dim productOK As Boolean = False
         Dim found As Boolean = True
 
         Dim errMsg As String = Nothing
@@ -383,10 +383,10 @@ Partial Class ProjectConverter
             If ((args(i).ToUpper(CultureInfo.InvariantCulture) = "QAC" Or _
                 args(i).ToUpper(CultureInfo.InvariantCulture) = "QACPP" Or _
                 args(i).ToUpper(CultureInfo.InvariantCulture) = "QAC++") And _
-                 Not fileNameOK) Then
+                 Not productOK) Then
 
                 product = args(i).ToUpper(CultureInfo.InvariantCulture).Replace("QAC++", "QACPP")
-                fileNameOK = True
+                productOK = True
             Else
                 Select Case args(i)
                     Case "--mp"
@@ -520,7 +520,7 @@ Partial Class ProjectConverter
 
         ' Concatenating onto Nothing treats it as an empty string. With both parts missing the
         ' result is " product  VC project or a solution  must be defined."
-        If Not fileNameOK Then
+        If Not productOK Then
             errMsg = errMsg + " product "
         End If
         If Not found Then
@@ -561,10 +561,10 @@ Partial Class ProjectConverter
                     Return 1
                 Else
                     WriteLog("Only the personality file")
-                    Dim anl_error As String
+                    Dim anlPersFile As String
                     Dim pers As New VCProjectProperties(vcproject.Platforms, conf, vcproject.ProjectDirectory, vcproject.Name, sysIncludeDir, tab, pretok, usrAnlPers, indent, anlAddOptFileName, destPath, qaPrjName, product)
-                    anl_error = pers.CreateVSAnalyserPers(vcproject, False, VSPers, Microsoft.VisualStudio.VCProjectEngine.pchOption.pchNone)
-                    If Not String.IsNullOrEmpty(anl_error) Then
+                    anlPersFile = pers.CreateVSAnalyserPers(vcproject, False, VSPers, Microsoft.VisualStudio.VCProjectEngine.pchOption.pchNone)
+                    If Not String.IsNullOrEmpty(anlPersFile) Then
                         WriteLog("Analyser Personality OK: " + VSPers)
                     Else
                         Return 2
