@@ -38,7 +38,7 @@ Public Class MessageFilter
 #Region "IOleMessageFilter Members"
 
     Private Function IOleMessageFilter_HandleInComingCall(ByVal dwCallType As Int32, _
-        ByVal hTaskCallee As IntPtr, ByVal dwTickCount As Int32, ByVal dwRejectType As IntPtr) As Int32 _
+        ByVal hTaskCaller As IntPtr, ByVal dwTickCount As Int32, ByVal lpInterfaceInfo As IntPtr) As Int32 _
         Implements IOleMessageFilter.HandleInComingCall
         Return CType(SERVERCALL.SERVERCALL_HANDLED, Int32)
     End Function
