@@ -366,9 +366,7 @@ Partial Friend Class ProjectConverter
     ''' All console text, including the usage and return code lines, goes to standard error.
     ''' </summary>
     Public Shared Sub WriteToConsole(ByVal text As String)
-        Dim w As IO.TextWriter
-        w = Console.Error
-        w.WriteLine(text)
+        Console.Error.WriteLine(text)
     End Sub
 
     ' ------------
@@ -448,14 +446,14 @@ Partial Friend Class ProjectConverter
             End If
 
             'Check the parameters 
-            Dim params As String = InitiateVariables(args)
+            Dim missingParams As String = InitiateVariables(args)
             ' With --ver, the missing-option message is replaced by exit code 0. When all
             ' required options are present, --ver does not stop the run.
-            If params IsNot Nothing Then
+            If missingParams IsNot Nothing Then
                 If ver Then
                     Return 0
                 Else
-                    WriteToConsole(params & vbCrLf & usage)
+                    WriteToConsole(missingParams & vbCrLf & usage)
                     WriteToConsole("Return Code: 2")
                     Return 2
                 End If
@@ -534,7 +532,7 @@ Partial Friend Class ProjectConverter
                 ' The per-project settings file sits next to the project; for example,
                 ' C:\p\a.vcxproj with product QAC gives C:\p\a.vcxproj.QACsettings.
                 ' VCProjectUserSettings is called only when that file is absent.
-                userPrjSettingsFname = CStr(vcprojList.Item(i) & "." & product & "settings")
+                userPrjSettingsFname = vcprojList.Item(i) & "." & product & "settings"
                 If Not IO.File.Exists(userPrjSettingsFname) Then
                     prjSettingsRef = VSProjectConverter.GetVCProject(CType(vcprojList.Item(i), String))
                     VsUtills.VCProjectUserSettings(CType(vcprojList.Item(i), String), product, prjSettingsRef, vccfgName, False)

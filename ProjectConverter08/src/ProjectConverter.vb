@@ -244,7 +244,7 @@ Partial Class ProjectConverter
                             Main = 3
                             Exit Function
                         Else
-                            projDir = CStr(System.IO.Path.GetDirectoryName(System.IO.Path.GetFullPath(ideSolName)))
+                            projDir = System.IO.Path.GetDirectoryName(System.IO.Path.GetFullPath(ideSolName))
                             isSol = True
                         End If
                     End If
@@ -269,7 +269,7 @@ Partial Class ProjectConverter
                 ' The settings file sits beside the project file. For example, C:\p\a.vcproj with
                 ' product QAC gives C:\p\a.vcproj.QACsettings. It is generated only when absent,
                 ' so an existing one is never rewritten here.
-                Dim userSettingsFile As String = CStr(vcprojList.Item(projIndex) & "." & product & "settings")
+                Dim userSettingsFile As String = vcprojList.Item(projIndex) & "." & product & "settings"
                 If Not System.IO.File.Exists(userSettingsFile) Then
 
                     Dim vcProj1 As VCProject = VSCommonLib.VSProjectConverter.GetVCProject(CStr(vcprojList.Item(projIndex)))
@@ -334,20 +334,20 @@ Partial Class ProjectConverter
                 End If
             End If
 
-            Dim vcProj As VSCommonLib.VSProjectConverter = New VSCommonLib.VSProjectConverter(product, AnlPersOpt, CompPersOpt, MsgPersOpt, usrAnlPers, _
+            Dim vsPrjConv As VSCommonLib.VSProjectConverter = New VSCommonLib.VSProjectConverter(product, AnlPersOpt, CompPersOpt, MsgPersOpt, usrAnlPers, _
                                                                                                destPath, repOutput, srcFilterOpt, vcprojList, vcsolutionName, _
                                                                                                tab, indent, vccfgName, vcconfList, settingsFileName, anlAddOptFileName, _
                                                                                                pretok, build, buildProject, onlyVSPers, sysIncludeDir, qaPrjName, ideSolName, sln, logfileName)
 
-            vcProj.SetLogFileName(logfileName)
+            vsPrjConv.SetLogFileName(logfileName)
 
-            vcProj.EliminateSubProjects()
+            vsPrjConv.EliminateSubProjects()
 
             If Not sln Is Nothing Then
 
                 Dim pRes As Integer = 0
 
-                pRes = vcProj.GetArgsVCProjectList(argvcprojList)
+                pRes = vsPrjConv.GetArgsVCProjectList(argvcprojList)
 
                 ' A result of 3 from building the argument project list ends the run with code 3.
                 ' No message is printed here.
@@ -357,7 +357,7 @@ Partial Class ProjectConverter
                     Exit Function
                 End If
 
-                vcProj.SetArgVCProjList(argvcprojList)
+                vsPrjConv.SetArgVCProjList(argvcprojList)
             Else
                 If vcprojList.Count = 0 And argvcprojList.Count = 0 And vcsolutionName.Count > 0 Then
                     If isSol Then
@@ -397,8 +397,8 @@ Partial Class ProjectConverter
             ' own codes 1 to 7. A result of 0 becomes 10, which is mapped back to 0 below, and a
             ' result of 2 becomes 12. Unlisted results keep their shifted value as the process
             ' exit code.
-            rCode = vcProj.CreateQAProject() + 10
-            qaPrjName = vcProj.getQAName()
+            rCode = vsPrjConv.CreateQAProject() + 10
+            qaPrjName = vsPrjConv.getQAName()
 
             Select Case rCode
                 Case 10
@@ -601,7 +601,7 @@ Partial Class ProjectConverter
                 VSPers = System.IO.Path.GetFullPath(args(argIndex + 1))
 
             ElseIf args(argIndex) = "--sysinclude" Then
-                sysIncludeDir = CStr(args(argIndex + 1))
+                sysIncludeDir = args(argIndex + 1)
                 argIndex = argIndex + 1
             ElseIf args(argIndex) = "--name" Then
 
@@ -624,11 +624,11 @@ Partial Class ProjectConverter
                 ' This always overwrites the default and yields four parts, e.g. 2.0.0.0.
                 asembVer = an.Version.Major & "." & an.Version.Minor & "." & an.Version.Build & "." & an.Version.Revision
 
-                Dim messageOUT As String = CStr("" & vbCrLf & _
+                Dim messageOUT As String = "" & vbCrLf & _
                                     "Project Converter " & asembVer & " for " & Tstamp & vbCrLf & _
                                     "Converts VC " & vsVer & " Projects to QA C/C++ projects." & vbCrLf & _
                                     "Copyright (c) Example Tools 2012" & vbCrLf & vbCrLf & _
-                                    usage)
+                                    usage
 
                 WriteToConsole(messageOUT)
                 ver = True
@@ -756,7 +756,7 @@ Partial Class ProjectConverter
     Public Shared Sub CloseDTE()
         Try
             If Not dteObject Is Nothing Then
-                CType(sln, EnvDTE._Solution).Close(False)
+                sln.Close(False)
                 dteObject.Quit()
             End If
             MessageFilter.Revoke()
@@ -786,8 +786,7 @@ Partial Class ProjectConverter
     ''' All console output, including the return-code lines, goes to standard error.
     ''' </summary>
     Public Shared Sub WriteToConsole(ByVal text As String)
-        Dim cons As IO.TextWriter = Console.Error
-        cons.WriteLine(text)
+        Console.Error.WriteLine(text)
     End Sub
 
 End Class
