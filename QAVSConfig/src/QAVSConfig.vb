@@ -202,22 +202,22 @@ Public Class QAVSConfig
     End Function
     ''' <summary>
     ''' cfgSettings holds a single DocumentName, so every read first points it at the right file.
-    ''' When the project read comes back empty and bflag is True, the value is taken from the
+    ''' When the project read comes back empty and notFound is True, the value is taken from the
     ''' default file and written into the project file, and DocumentName is left on the project
     ''' file.
     ''' </summary>
     Private Function ConfigMyGet(ByVal keyName As String) As String
         Dim value As String = ""
-        Dim bflag As Boolean = False
+        Dim notFound As Boolean = False
         If String.IsNullOrEmpty(usrCfgFile) Then
             cfgSettings.DocumentName = defSettingsFile
             value = cfgSettings.MyGet(keyName, False)
         Else
             cfgSettings.DocumentName = usrCfgFile
-            value = cfgSettings.MyGet(keyName, bflag)
+            value = cfgSettings.MyGet(keyName, notFound)
         End If
 
-        If (String.IsNullOrEmpty(value) And bflag) Then
+        If (String.IsNullOrEmpty(value) And notFound) Then
             cfgSettings.DocumentName = defSettingsFile
             value = cfgSettings.MyGet(keyName, False)
             cfgSettings.DocumentName = usrCfgFile
