@@ -3,7 +3,7 @@ Imports VSCommonLib
 
 Public Class QAVSConfig
     Dim cfgSettings As New MySettings
-    Dim product, QAConfigLoc, vsReadMe As String
+    Dim product, QAConfigLoc, vsUserGuide As String
     ''' <summary>
     ''' These are Shared, so they outlive a single dialog. Init overwrites usrCfgFile, cfgName and
     ''' dllLoc only when their option is present, so a second dialog in the same process keeps the
@@ -41,17 +41,17 @@ Public Class QAVSConfig
             VSVer = cmds(2).Trim(ControlChars.Quote)
             VsUtills.VsVersion = VSVer
             VsUtills.ProductName = VSVer
-            ' Any other version string leaves vsReadMe unset, and the help button then gets only
+            ' Any other version string leaves vsUserGuide unset, and the help button then gets only
             ' the folder.
             Select Case VSVer
                 Case "2003"
-                    vsReadMe = My.Resources.usrGuide03
+                    vsUserGuide = My.Resources.usrGuide03
                 Case "2005"
-                    vsReadMe = My.Resources.usrGuide05
+                    vsUserGuide = My.Resources.usrGuide05
                 Case "2008"
-                    vsReadMe = My.Resources.usrGuide08
+                    vsUserGuide = My.Resources.usrGuide08
                 Case "2010"
-                    vsReadMe = My.Resources.usrGuide10
+                    vsUserGuide = My.Resources.usrGuide10
             End Select
             If product.Equals("QAC") Then
                 prodPath = VSObvitorEnv.getProductPath("QAC")
@@ -98,8 +98,8 @@ Public Class QAVSConfig
             Dim sChar As String = """"
             ' --path is only whitespace-trimmed in the loop, so its quotes are stripped here.
             dllLoc = dllLoc.Trim(sChar.ToCharArray)
-            ' The help path is built as dllLoc + vsReadMe, so the folder needs a trailing
-            ' separator: "C:\Tools" becomes "C:\Tools\" before the readme name is appended.
+            ' The help path is built as dllLoc + vsUserGuide, so the folder needs a trailing
+            ' separator: "C:\Tools" becomes "C:\Tools\" before the user guide name is appended.
             If Not (dllLoc.EndsWith("\")) Then
                 dllLoc += "\"
             End If
@@ -426,8 +426,8 @@ Public Class QAVSConfig
 
     Private Sub Button_Help_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_Help.Click
         ' The path is quoted so that spaces in the install folder survive when the shell opens the
-        ' readme with its associated viewer.
-        Dim strHelp As String = """" + dllLoc + vsReadMe + """"
+        ' user guide with its associated viewer.
+        Dim strHelp As String = """" + dllLoc + vsUserGuide + """"
         Try
             System.Diagnostics.Process.Start(strHelp)
         Catch ex As Exception
