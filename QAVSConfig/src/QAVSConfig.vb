@@ -306,7 +306,7 @@ Public Class QAVSConfig
     Private Sub Button_OK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_OK.Click
         Dim userCfgFilePath As String
         Dim defCfgFileObvitor As String
-        Dim userAppCfgFileObvitor As String
+        Dim qacppCfgFile As String
         Dim _msg As String
         Dim qaCfgFile As String
         Dim folderPath As String
@@ -350,25 +350,25 @@ Public Class QAVSConfig
                 defCfgFileObvitor = VSObvitorEnv.GetUserAppFolder() + "QAC\qavs.cfg"
             End If
             qaCfgFile = ""
-            userAppCfgFileObvitor = ""
+            qacppCfgFile = ""
             ' A sibling file with the same base name and the other extension replaces that default
             ' when it exists. For example, C:\p\a.QACsettings pairs with C:\p\a.QACPPsettings.
             If Not String.IsNullOrEmpty(usrCfgFile) Then
                 folderPath = Path.GetDirectoryName(Path.GetFullPath(usrCfgFile)).TrimEnd("\") + "\"
                 fileName = Path.GetFileNameWithoutExtension(usrCfgFile)
                 qaCfgFile = folderPath + fileName + ".QACsettings"
-                userAppCfgFileObvitor = folderPath + fileName + ".QACPPsettings"
+                qacppCfgFile = folderPath + fileName + ".QACPPsettings"
 
                 'check if a qacpp/qac settings exists
-                Dim userAppCfgFile As String
-                userAppCfgFile = ""
+                Dim siblingCfgFile As String
+                siblingCfgFile = ""
                 If Path.GetExtension(usrCfgFile).ToLowerInvariant.Equals(".qacsettings") Then
-                    userAppCfgFile = userAppCfgFileObvitor
+                    siblingCfgFile = qacppCfgFile
                 Else
-                    userAppCfgFile = qaCfgFile
+                    siblingCfgFile = qaCfgFile
                 End If
-                If (File.Exists(userAppCfgFile)) Then
-                    defCfgFileObvitor = userAppCfgFile
+                If (File.Exists(siblingCfgFile)) Then
+                    defCfgFileObvitor = siblingCfgFile
                 End If
             End If
 
@@ -394,7 +394,7 @@ Public Class QAVSConfig
             If Not String.IsNullOrEmpty(qaCfgFile) And Not String.IsNullOrEmpty(qaCfgFile) Then
                 ' This check runs only when a project file was given, because only then are the
                 ' paired .qacsettings and .qacppsettings paths known.
-                If Not VsUtills.IsAnalysingAll("QAC", qaCfgFile) And Not VsUtills.IsAnalysingAll("QACPP", userAppCfgFileObvitor) Then
+                If Not VsUtills.IsAnalysingAll("QAC", qaCfgFile) And Not VsUtills.IsAnalysingAll("QACPP", qacppCfgFile) Then
                     VsUtills.SaveProductAnalyseAll("")
                 End If
             End If
