@@ -530,10 +530,10 @@ Public Class QAVSConfig
 
 
     Private Sub BEAdd_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BEAdd.Click
-        Dim addición As String = Me.TBAdditionalVia.Text
-        addición = VsUtills.EvaluatePath(addición, False)
+        Dim addOptPath As String = Me.TBAdditionalVia.Text
+        addOptPath = VsUtills.EvaluatePath(addOptPath, False)
         Try
-            System.Diagnostics.Process.Start("write", """" + addición + """")
+            System.Diagnostics.Process.Start("write", """" + addOptPath + """")
         Catch ex As Exception
             MessageBox.Show("Wrong Product Path argument!" + vbCrLf + ex.ToString, _
                 My.Resources.vsMessage, MessageBoxButtons.OK, MessageBoxIcon.Error)
