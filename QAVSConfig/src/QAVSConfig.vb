@@ -572,9 +572,9 @@ Public Class QAVSConfig
     End Sub
 
     Private Sub ButtonOutput_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonOutput.Click
-        Dim outputFolder = New FolderBrowserDialog
+        Dim outputFolderDialog = New FolderBrowserDialog
         Try
-            outputFolder.Description = "Select a directory for QA analysis output"
+            outputFolderDialog.Description = "Select a directory for QA analysis output"
             Dim defOutDir As String
             Dim outPath As String = Me.TBOutput.Text
             outPath = VsUtills.EvaluatePath(outPath, False)
@@ -584,11 +584,11 @@ Public Class QAVSConfig
             Else
                 defOutDir = VsUtills.GetOutputDir(product, "", False)
             End If
-            outputFolder.SelectedPath = defOutDir
+            outputFolderDialog.SelectedPath = defOutDir
             ' The text changes only when the user confirms a folder different from the one the
             ' browser opened on.
-            If (outputFolder.ShowDialog() = System.Windows.Forms.DialogResult.OK AndAlso Not defOutDir.Equals(outputFolder.SelectedPath)) Then
-                Me.TBOutput.Text = outputFolder.SelectedPath
+            If (outputFolderDialog.ShowDialog() = System.Windows.Forms.DialogResult.OK AndAlso Not defOutDir.Equals(outputFolderDialog.SelectedPath)) Then
+                Me.TBOutput.Text = outputFolderDialog.SelectedPath
             End If
         Catch ex As Exception
             MessageBox.Show("Cannot select Folder" + vbCrLf + ex.ToString, _
