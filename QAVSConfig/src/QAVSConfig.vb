@@ -95,9 +95,8 @@ Public Class QAVSConfig
                 product = ""
                 Return
             End If
-            Dim sChar As String = """"
             ' --path is only whitespace-trimmed in the loop, so its quotes are stripped here.
-            dllLoc = dllLoc.Trim(sChar.ToCharArray)
+            dllLoc = dllLoc.Trim(ControlChars.Quote)
             ' The help path is built as dllLoc + vsUserGuide, so the folder needs a trailing
             ' separator: "C:\Tools" becomes "C:\Tools\" before the user guide name is appended.
             If Not (dllLoc.EndsWith("\")) Then
