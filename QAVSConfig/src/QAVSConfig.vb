@@ -3,7 +3,7 @@ Imports VSCommonLib
 
 Public Class QAVSConfig
     Dim cfgSettings As New MySettings
-    Dim product, QAConfigLoc, vsReadMe As String
+    Dim product, QAConfigLoc, vsUserGuide As String
     ''' <summary>
     ''' These are Shared, so they outlive a single dialog. Init overwrites usrCfgFile, cfgName and
     ''' dllLoc only when their option is present, so a second dialog in the same process keeps the
@@ -41,17 +41,17 @@ Public Class QAVSConfig
             VSVer = cmds(2).Trim(ControlChars.Quote)
             VsUtills.VsVersion = VSVer
             VsUtills.ProductName = VSVer
-            ' Any other version string leaves vsReadMe unset, and the help button then gets only
+            ' Any other version string leaves vsUserGuide unset, and the help button then gets only
             ' the folder.
             Select Case VSVer
                 Case "2003"
-                    vsReadMe = My.Resources.usrGuide03
+                    vsUserGuide = My.Resources.usrGuide03
                 Case "2005"
-                    vsReadMe = My.Resources.usrGuide05
+                    vsUserGuide = My.Resources.usrGuide05
                 Case "2008"
-                    vsReadMe = My.Resources.usrGuide08
+                    vsUserGuide = My.Resources.usrGuide08
                 Case "2010"
-                    vsReadMe = My.Resources.usrGuide10
+                    vsUserGuide = My.Resources.usrGuide10
             End Select
             If product.Equals("QAC") Then
                 prodPath = VSObvitorEnv.getProductPath("QAC")
@@ -95,11 +95,10 @@ Public Class QAVSConfig
                 product = ""
                 Return
             End If
-            Dim sChar As String = """"
             ' --path is only whitespace-trimmed in the loop, so its quotes are stripped here.
-            dllLoc = dllLoc.Trim(sChar.ToCharArray)
-            ' The help path is built as dllLoc + vsReadMe, so the folder needs a trailing
-            ' separator: "C:\Tools" becomes "C:\Tools\" before the readme name is appended.
+            dllLoc = dllLoc.Trim(ControlChars.Quote)
+            ' The help path is built as dllLoc + vsUserGuide, so the folder needs a trailing
+            ' separator: "C:\Tools" becomes "C:\Tools\" before the user guide name is appended.
             If Not (dllLoc.EndsWith("\")) Then
                 dllLoc += "\"
             End If
@@ -202,22 +201,22 @@ Public Class QAVSConfig
     End Function
     ''' <summary>
     ''' cfgSettings holds a single DocumentName, so every read first points it at the right file.
-    ''' When the project read comes back empty and bflag is True, the value is taken from the
+    ''' When the project read comes back empty and notFound is True, the value is taken from the
     ''' default file and written into the project file, and DocumentName is left on the project
     ''' file.
     ''' </summary>
     Private Function ConfigMyGet(ByVal keyName As String) As String
         Dim value As String = ""
-        Dim bflag As Boolean = False
+        Dim notFound As Boolean = False
         If String.IsNullOrEmpty(usrCfgFile) Then
             cfgSettings.DocumentName = defSettingsFile
             value = cfgSettings.MyGet(keyName, False)
         Else
             cfgSettings.DocumentName = usrCfgFile
-            value = cfgSettings.MyGet(keyName, bflag)
+            value = cfgSettings.MyGet(keyName, notFound)
         End If
 
-        If (String.IsNullOrEmpty(value) And bflag) Then
+        If (String.IsNullOrEmpty(value) And notFound) Then
             cfgSettings.DocumentName = defSettingsFile
             value = cfgSettings.MyGet(keyName, False)
             cfgSettings.DocumentName = usrCfgFile
@@ -306,7 +305,7 @@ Public Class QAVSConfig
     Private Sub Button_OK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_OK.Click
         Dim userCfgFilePath As String
         Dim defCfgFileObvitor As String
-        Dim userAppCfgFileObvitor As String
+        Dim qacppCfgFile As String
         Dim _msg As String
         Dim qaCfgFile As String
         Dim folderPath As String
@@ -350,25 +349,25 @@ Public Class QAVSConfig
                 defCfgFileObvitor = VSObvitorEnv.GetUserAppFolder() + "QAC\qavs.cfg"
             End If
             qaCfgFile = ""
-            userAppCfgFileObvitor = ""
+            qacppCfgFile = ""
             ' A sibling file with the same base name and the other extension replaces that default
             ' when it exists. For example, C:\p\a.QACsettings pairs with C:\p\a.QACPPsettings.
             If Not String.IsNullOrEmpty(usrCfgFile) Then
                 folderPath = Path.GetDirectoryName(Path.GetFullPath(usrCfgFile)).TrimEnd("\") + "\"
                 fileName = Path.GetFileNameWithoutExtension(usrCfgFile)
                 qaCfgFile = folderPath + fileName + ".QACsettings"
-                userAppCfgFileObvitor = folderPath + fileName + ".QACPPsettings"
+                qacppCfgFile = folderPath + fileName + ".QACPPsettings"
 
                 'check if a qacpp/qac settings exists
-                Dim userAppCfgFile As String
-                userAppCfgFile = ""
+                Dim siblingCfgFile As String
+                siblingCfgFile = ""
                 If Path.GetExtension(usrCfgFile).ToLowerInvariant.Equals(".qacsettings") Then
-                    userAppCfgFile = userAppCfgFileObvitor
+                    siblingCfgFile = qacppCfgFile
                 Else
-                    userAppCfgFile = qaCfgFile
+                    siblingCfgFile = qaCfgFile
                 End If
-                If (File.Exists(userAppCfgFile)) Then
-                    defCfgFileObvitor = userAppCfgFile
+                If (File.Exists(siblingCfgFile)) Then
+                    defCfgFileObvitor = siblingCfgFile
                 End If
             End If
 
@@ -394,7 +393,7 @@ Public Class QAVSConfig
             If Not String.IsNullOrEmpty(qaCfgFile) And Not String.IsNullOrEmpty(qaCfgFile) Then
                 ' This check runs only when a project file was given, because only then are the
                 ' paired .qacsettings and .qacppsettings paths known.
-                If Not VsUtills.IsAnalysingAll("QAC", qaCfgFile) And Not VsUtills.IsAnalysingAll("QACPP", userAppCfgFileObvitor) Then
+                If Not VsUtills.IsAnalysingAll("QAC", qaCfgFile) And Not VsUtills.IsAnalysingAll("QACPP", qacppCfgFile) Then
                     VsUtills.SaveProductAnalyseAll("")
                 End If
             End If
@@ -426,8 +425,8 @@ Public Class QAVSConfig
 
     Private Sub Button_Help_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_Help.Click
         ' The path is quoted so that spaces in the install folder survive when the shell opens the
-        ' readme with its associated viewer.
-        Dim strHelp As String = """" + dllLoc + vsReadMe + """"
+        ' user guide with its associated viewer.
+        Dim strHelp As String = """" + dllLoc + vsUserGuide + """"
         Try
             System.Diagnostics.Process.Start(strHelp)
         Catch ex As Exception
@@ -530,10 +529,10 @@ Public Class QAVSConfig
 
 
     Private Sub BEAdd_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BEAdd.Click
-        Dim addición As String = Me.TBAdditionalVia.Text
-        addición = VsUtills.EvaluatePath(addición, False)
+        Dim addOptPath As String = Me.TBAdditionalVia.Text
+        addOptPath = VsUtills.EvaluatePath(addOptPath, False)
         Try
-            System.Diagnostics.Process.Start("write", """" + addición + """")
+            System.Diagnostics.Process.Start("write", """" + addOptPath + """")
         Catch ex As Exception
             MessageBox.Show("Wrong Product Path argument!" + vbCrLf + ex.ToString, _
                 My.Resources.vsMessage, MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -572,9 +571,9 @@ Public Class QAVSConfig
     End Sub
 
     Private Sub ButtonOutput_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonOutput.Click
-        Dim outputFolder = New FolderBrowserDialog
+        Dim outputFolderDialog = New FolderBrowserDialog
         Try
-            outputFolder.Description = "Select a directory for QA analysis output"
+            outputFolderDialog.Description = "Select a directory for QA analysis output"
             Dim defOutDir As String
             Dim outPath As String = Me.TBOutput.Text
             outPath = VsUtills.EvaluatePath(outPath, False)
@@ -584,11 +583,11 @@ Public Class QAVSConfig
             Else
                 defOutDir = VsUtills.GetOutputDir(product, "", False)
             End If
-            outputFolder.SelectedPath = defOutDir
+            outputFolderDialog.SelectedPath = defOutDir
             ' The text changes only when the user confirms a folder different from the one the
             ' browser opened on.
-            If (outputFolder.ShowDialog() = System.Windows.Forms.DialogResult.OK AndAlso Not defOutDir.Equals(outputFolder.SelectedPath)) Then
-                Me.TBOutput.Text = outputFolder.SelectedPath
+            If (outputFolderDialog.ShowDialog() = System.Windows.Forms.DialogResult.OK AndAlso Not defOutDir.Equals(outputFolderDialog.SelectedPath)) Then
+                Me.TBOutput.Text = outputFolderDialog.SelectedPath
             End If
         Catch ex As Exception
             MessageBox.Show("Cannot select Folder" + vbCrLf + ex.ToString, _
