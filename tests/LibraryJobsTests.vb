@@ -1,5 +1,5 @@
 ''' <summary>
-''' The library's IDE jobs (reference jobs 21-34), each run as a user runs it: the library example
+''' The library's IDE jobs, each run as a user runs it: the library example
 ''' VSCommonLibExample.exe under mono on a copy of the add-in install (out/bin, qac, qacpp) and of
 ''' tests/data, with the analyser stand-in registered for the run (stubs/analyser/register.sh) in a
 ''' registry and HOME of its own. The checks read what the run wrote: the IDE's echo on standard

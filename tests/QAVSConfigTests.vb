@@ -1,5 +1,5 @@
 ''' <summary>
-''' The settings dialog QAVSConfig.exe (reference jobs 14-20), run as a user runs it: the built
+''' The settings dialog QAVSConfig.exe, run as a user runs it: the built
 ''' program under mono on the X display of the test run (xvfb-run), from a copy of the add-in install
 ''' (out/bin, qac, qacpp) with the analyser stand-in registered for the run (stubs/analyser/register.sh)
 ''' in a registry and HOME of its own, and the user profile as SetUserProfile lays it out on a first
