@@ -67,9 +67,9 @@ Module Example
                     Dim product As String = VsUtills.GetProduct()
                     Console.WriteLine("SetObvitorEnv: " & VSObvitorEnv.SetObvitorEnv(product))
                     ' The variables as set, under the names they got.
-                    For Each name As Collections.DictionaryEntry In Environment.GetEnvironmentVariables()
-                        If {product & "PATH", product & "BIN", product & "TEMP", product & "OUTPATH", product & "HELPFILES", "ELRIFEN_DEFAULT_BROWSER", "QAVSADDIN"}.Contains(CStr(name.Key).ToUpperInvariant()) Then
-                            Console.WriteLine(name.Key & "=" & name.Value)
+                    For Each variable As Collections.DictionaryEntry In Environment.GetEnvironmentVariables()
+                        If {product & "PATH", product & "BIN", product & "TEMP", product & "OUTPATH", product & "HELPFILES", "ELRIFEN_DEFAULT_BROWSER", "QAVSADDIN"}.Contains(CStr(variable.Key).ToUpperInvariant()) Then
+                            Console.WriteLine(variable.Key & "=" & variable.Value)
                         End If
                     Next
                     For Each ver As String In VSObvitorEnv.GetListKeys(product)
